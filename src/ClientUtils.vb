@@ -1,0 +1,22 @@
+Imports System.Security.Principal
+Imports System.Security.Cryptography
+Imports System.Math
+Imports System.Web.Mail
+Imports Microsoft.VisualBasic
+
+Public Class ClientUtils
+
+	''' <summary>
+	''' tmpPage is late-bound. Any failure, such as an object with no Response, is ignored, and the
+	''' script closes the top-level browser window.
+	''' </summary>
+	Public Function CloseThisWindow(ByVal tmpPage)
+
+		Try
+			tmpPage.Response.Write("<script>top.window.close();</script>")
+		Catch
+		End Try
+
+	End Function
+
+End Class
