@@ -216,6 +216,7 @@ Public Class SystemRosters
       Dim strColNumbers(5) As String
       Dim strArrows(5) As String
       Dim intDirection As Integer
+      Dim i As Integer
 
       For i = 1 To 5
 
