@@ -23,7 +23,9 @@ wait_port() { for _ in $(seq 1 "${3:-120}"); do (echo > "/dev/tcp/$1/$2") 2>/dev
 # PostgreSQL, with the role the stand-in uses
 PGVER=$(ls /usr/lib/postgresql | sort -n | tail -1)
 [ -n "$(pg_lsclusters -h | awk '$2=="main"')" ] || pg_createcluster "$PGVER" main
-pg_ctlcluster "$PGVER" main start 2>/dev/null || true
+if ! (echo > /dev/tcp/127.0.0.1/5432) 2>/dev/null; then
+  pg_ctlcluster "$PGVER" main start && echo "$PGVER" > "$RUN/postgres.started"
+fi
 wait_port 127.0.0.1 5432
 runuser -u postgres -- psql -qtAc "SELECT 1 FROM pg_roles WHERE rolname='syrabex'" | grep -q 1 ||
   runuser -u postgres -- psql -qc "CREATE ROLE syrabex LOGIN SUPERUSER PASSWORD 'syrabex'"
@@ -37,7 +39,8 @@ wait_port 127.0.0.1 1433
 
 # The site: Mono's FastCGI server behind nginx
 if ! (echo > /dev/tcp/127.0.0.1/8080) 2>/dev/null; then
-  nohup fastcgi-mono-server4 /applications=/:"$ROOT/src/" /socket=tcp:127.0.0.1:9000 > "$RUN/fastcgi.log" 2>&1 &
+  # Custom_Button_Bar.aspx.vb finds its XML through a Windows path: run in the web root so that it is found.
+  (cd "$ROOT/src" && exec nohup fastcgi-mono-server4 /applications=/:"$ROOT/src/" /socket=tcp:127.0.0.1:9000 > "$RUN/fastcgi.log" 2>&1) &
   echo $! > "$RUN/fastcgi.pid"
   cat > "$RUN/nginx.conf" <<CONF
 daemon off;

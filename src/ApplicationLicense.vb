@@ -166,13 +166,13 @@ Public Class ApplicationLicense
 	End Function
 
 	''' <summary>
-	''' Staff with Archived NULL count as active. Returns -1 when the query fails.
+	''' Staff with Archive NULL count as active. Returns -1 when the query fails.
 	''' </summary>
 	Public Function Get_StaffCount() As Integer
 		Dim intStaff As Integer
 
 		Try
-			strSQL = "SELECT COUNT(pkStaffID) AS NumRec FROM tbl_VERSStaffMember WHERE Archived = 0 OR Archived IS NULL"
+			strSQL = "SELECT COUNT(pkStaffID) AS NumRec FROM tbl_VERSStaffMember WHERE Archive = 0 OR Archive IS NULL"
 			Dim dtrStaffCount As SqlClient.SqlDataReader = SqlHelper.ExecuteReader(strConnectionString, CommandType.Text, strSQL)
 			If dtrStaffCount.Read Then
 				intStaff = CInt(dtrStaffCount("NumRec"))
