@@ -111,8 +111,8 @@ Public Class [Global]
             ' instead.
             Server.ClearError()
 
-            ' OpenError.aspx looks the entry up in System_Errors by this ErrorID.
-            Response.Redirect("OpenError.aspx?ErrorID=" & strErrorID)
+            ' OpenError.aspx, at the application root, looks the entry up in System_Errors by this ErrorID.
+            Response.Redirect("~/OpenError.aspx?ErrorID=" & strErrorID)
         End If
     End Sub
 
