@@ -9,6 +9,7 @@ Imports System.Text.RegularExpressions
 Public Class Browser
     Public Const BaseUrl As String = "http://127.0.0.1:8080/"
     Public Const ConnectionString As String = "Data Source=127.0.0.1,1433;Initial Catalog=ERS;User ID=ers;Password=ers;"
+    Public Shared ReadOnly RepositoryRoot As String = FindRoot()
     Private ReadOnly objClient As HttpClient
     Public Html As String
     Public Url As Uri
@@ -44,6 +45,14 @@ Public Class Browser
     Public Shared Function Attribute(ByVal strTag As String, ByVal strName As String) As String
         Dim objMatch As Match = Regex.Match(strTag, "\s" & strName & "=""([^""]*)""", RegexOptions.IgnoreCase)
         Return If(objMatch.Success, WebUtility.HtmlDecode(objMatch.Groups(1).Value), "")
+    End Function
+
+    Private Shared Function FindRoot() As String
+        Dim strFolder As String = AppContext.BaseDirectory
+        Do Until IO.File.Exists(IO.Path.Combine(strFolder, "start.sh"))
+            strFolder = IO.Path.GetDirectoryName(strFolder.TrimEnd(IO.Path.DirectorySeparatorChar))
+        Loop
+        Return strFolder
     End Function
 
     Private Function Read(ByVal objResponse As HttpResponseMessage) As String
