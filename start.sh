@@ -33,7 +33,7 @@ runuser -u postgres -- psql -qtAc "SELECT 1 FROM pg_roles WHERE rolname='syrabex
 
 # SQL Server stand-in (creates the database from db/schema.sql on first start)
 if ! (echo > /dev/tcp/127.0.0.1/1433) 2>/dev/null; then
-  nohup dotnet "$ROOT/stubs/SqlServer/bin/Release/net10.0/SqlServer.dll" "$ROOT/stubs/SqlServer/SqlServer.settings" > "$RUN/sqlserver.log" 2>&1 &
+  nohup dotnet "$ROOT/stubs/SqlServer/bin/Release/net10.0/SqlServer.dll" "${SQLSERVER_SETTINGS:-$ROOT/stubs/SqlServer/SqlServer.settings}" > "$RUN/sqlserver.log" 2>&1 &
   echo $! > "$RUN/sqlserver.pid"
 fi
 wait_port 127.0.0.1 1433
