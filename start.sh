@@ -17,6 +17,7 @@ fi
 
 dotnet build -nologo -v q "$ROOT/src/SyraBex.vbproj"
 dotnet build -nologo -v q "$ROOT/stubs/ErrorLogService/ErrorLogService.vbproj"
+dotnet build -nologo -v q "$ROOT/stubs/EmployeeDataService/EmployeeDataService.vbproj"
 dotnet build -nologo -v q -c Release "$ROOT/stubs/SqlServer/SqlServer.vbproj"
 
 wait_port() { for _ in $(seq 1 "${3:-120}"); do (echo > "/dev/tcp/$1/$2") 2>/dev/null && return 0; sleep 1; done; echo "no answer on $1:$2" >&2; return 1; }
@@ -41,7 +42,7 @@ wait_port 127.0.0.1 1433
 # The site: Mono's FastCGI server behind nginx; on port 8081 the stand-in web services
 if ! (echo > /dev/tcp/127.0.0.1/8080) 2>/dev/null; then
   # Custom_Button_Bar.aspx.vb finds its XML through a Windows path: run in the web root so that it is found.
-  (cd "$ROOT/src" && exec nohup fastcgi-mono-server4 /applications=/:"$ROOT/src/",127.0.0.1:8081:/eventswebservices:"$ROOT/stubs/ErrorLogService/" /socket=tcp:127.0.0.1:9000 > "$RUN/fastcgi.log" 2>&1) &
+  (cd "$ROOT/src" && exec nohup fastcgi-mono-server4 /applications=/:"$ROOT/src/",127.0.0.1:8081:/eventswebservices:"$ROOT/stubs/ErrorLogService/",127.0.0.1:8081:/wsgetemployeedata:"$ROOT/stubs/EmployeeDataService/" /socket=tcp:127.0.0.1:9000 > "$RUN/fastcgi.log" 2>&1) &
   echo $! > "$RUN/fastcgi.pid"
   cat > "$RUN/fastcgi.conf" <<CONF
 include /etc/nginx/fastcgi_params;
