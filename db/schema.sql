@@ -342,3 +342,289 @@ GO
 INSERT INTO dbo.tbl_VERSUsers (UserType, Username, Password, FirstName, LastName, LogonStatus, CanRunReports, CanRunAdminReports)
 VALUES (1, 'admin', 'admin', 'System', 'Administrator', 1, 1, 1)
 GO
+
+-- Location.aspx: one page of locations sorted by @SortBy (1 LocationName, 2 Address1, 3 City,
+-- 4 Phone1), descending when @SortOrder = -1; @ReqCriteria is a WHERE clause or empty.
+CREATE PROCEDURE dbo.sp_Get_Locations_By_Page
+    @ReqCriteria nvarchar(4000) = '',
+    @SortBy int = 1,
+    @SortOrder int = 1,
+    @CurrentPage int = 1,
+    @PageSize int = 10,
+    @TotalRecords int = 0 OUTPUT
+AS
+BEGIN
+    SET NOCOUNT ON
+    DECLARE @Order nvarchar(100)
+    DECLARE @First int
+    DECLARE @Last int
+    DECLARE @sql nvarchar(4000)
+    SET @Order = CASE @SortBy WHEN 2 THEN 'Address1' WHEN 3 THEN 'City' WHEN 4 THEN 'Phone1' ELSE 'LocationName' END
+    IF @SortOrder = -1 SET @Order = @Order + ' DESC'
+    IF @CurrentPage < 1 SET @CurrentPage = 1
+    SET @First = (@CurrentPage - 1) * @PageSize
+    SET @Last = @First + @PageSize
+    SET @sql = N'SELECT @n = COUNT(*) FROM tbl_VERSLocation ' + ISNULL(@ReqCriteria, '')
+    EXEC sp_executesql @sql, N'@n int OUTPUT', @n = @TotalRecords OUTPUT
+    SET @sql = N'SELECT pkLocationID, LocationName, Address1, City, Phone1, Archive FROM (SELECT pkLocationID, LocationName, Address1, City, Phone1, Archive, ROW_NUMBER() OVER (ORDER BY '
+        + @Order + ', pkLocationID) AS RowNum FROM tbl_VERSLocation ' + ISNULL(@ReqCriteria, '')
+        + ') p WHERE RowNum > @First AND RowNum <= @Last ORDER BY RowNum'
+    EXEC sp_executesql @sql, N'@First int, @Last int', @First = @First, @Last = @Last
+END
+GO
+
+-- LocationShift.aspx: one row per shift and weekday of a location, sorted by @SortBy (1 shift,
+-- 2 day, 3 start, 4 end, 5 minimum, 6 maximum staff), descending when @SortOrder = -1.
+CREATE PROCEDURE dbo.sp_Get_LocationShift
+    @LocationID int,
+    @SortBy int = 1,
+    @SortOrder int = 1
+AS
+BEGIN
+    SET NOCOUNT ON
+    DECLARE @Order nvarchar(100)
+    DECLARE @sql nvarchar(4000)
+    SET @Order = CASE @SortBy WHEN 2 THEN 'd.WeekDay' WHEN 3 THEN 's.StartTime' WHEN 4 THEN 's.EndTime'
+        WHEN 5 THEN 's.MinNoOfStaff' WHEN 6 THEN 's.MaxNoOfStaff' ELSE 's.pkShiftID' END
+    IF @SortOrder = -1 SET @Order = @Order + ' DESC'
+    SET @sql = N'SELECT s.pkShiftID, d.WeekDay, CASE d.WeekDay WHEN 1 THEN ''Monday'' WHEN 2 THEN ''Tuesday'' WHEN 3 THEN ''Wednesday'''
+        + ' WHEN 4 THEN ''Thursday'' WHEN 5 THEN ''Friday'' WHEN 6 THEN ''Saturday'' ELSE ''Sunday'' END AS DayName,'
+        + ' s.StartTime, s.EndTime, s.MinNoOfStaff, s.MaxNoOfStaff FROM tbl_VERSLocationShift s'
+        + ' INNER JOIN tbl_VERSDayShift d ON d.fkShiftID = s.pkShiftID WHERE s.fkLocationID = @LocationID ORDER BY '
+        + @Order + ', s.pkShiftID, d.WeekDay'
+    EXEC sp_executesql @sql, N'@LocationID int', @LocationID = @LocationID
+END
+GO
+
+-- Staff (issue 6): the staff list, unavailability, the staff services and the seeded rules.
+
+-- Staff.aspx.vb: one page of staff sorted by column @SortBy (1 FirstName .. 6 Casual) in @SortOrder
+-- (1 / -1); @ReqCriteria is the page's WHERE text; the count of all matches in @TotalRecords
+CREATE PROCEDURE dbo.sp_Get_Staffs_By_Page
+    @ReqCriteria nvarchar(1000) = '',
+    @SortBy int = 1,
+    @SortOrder int = 1,
+    @CurrentPage int = 1,
+    @PageSize int = 10,
+    @TotalRecords int = 0 OUTPUT
+AS
+BEGIN
+    DECLARE @Order nvarchar(100), @First int, @Last int, @sql nvarchar(4000)
+    SET @sql = N'SELECT @Total = COUNT(*) FROM tbl_VERSStaffMember ' + ISNULL(@ReqCriteria, '')
+    EXEC sp_executesql @sql, N'@Total int OUTPUT', @Total = @TotalRecords OUTPUT
+    SET @Order = CASE @SortBy WHEN 2 THEN 'LastName' WHEN 3 THEN 'AccessLevel' WHEN 4 THEN 'IsSupervisor' WHEN 5 THEN 'IsCoordinator' WHEN 6 THEN 'Casual' ELSE 'FirstName' END
+        + CASE WHEN @SortOrder < 0 THEN ' DESC' ELSE ' ASC' END
+    SET @First = (@CurrentPage - 1) * @PageSize
+    SET @Last = @First + @PageSize
+    SET @sql = N'SELECT pkStaffID, FirstName, LastName, AccessLevel, IsSupervisor, IsCoordinator, Casual, Archive FROM (SELECT pkStaffID, FirstName, LastName, AccessLevel, IsSupervisor, IsCoordinator, Casual, Archive, ROW_NUMBER() OVER (ORDER BY '
+        + @Order + ', pkStaffID) AS RowNum FROM tbl_VERSStaffMember ' + ISNULL(@ReqCriteria, '') + ') AS p WHERE RowNum > @First AND RowNum <= @Last ORDER BY RowNum'
+    EXEC sp_executesql @sql, N'@First int, @Last int', @First = @First, @Last = @Last
+END
+GO
+
+-- StaffAvailability.aspx.vb: a staff member's unavailable periods with their absence type
+CREATE PROCEDURE dbo.sp_ShowUnavailableStaff
+    @StaffID int
+AS
+SELECT a.pkAvailabilityID, a.UnavailableStart, a.UnavailableEnd, a.fkAbsenceType, t.AbsenceType
+FROM tbl_VERSStaffMemberAvailability a LEFT OUTER JOIN tbl_VERSAbsenceType t ON t.pkAbsenceTypeID = a.fkAbsenceType
+WHERE a.fkStaffID = @StaffID
+ORDER BY a.UnavailableStart, a.pkAvailabilityID
+GO
+
+-- wsStaffMember.GetStaffMember: the current staff in name order
+CREATE PROCEDURE dbo.sp_GetStaffMembers
+AS
+SELECT pkStaffID, fkContactID, EmployeeID, FirstName, LastName, AccessLevel, IsSupervisor, IsCoordinator, Casual, CashTrained, FTE
+FROM tbl_VERSStaffMember WHERE Archive = 0
+ORDER BY LastName, FirstName
+GO
+
+-- wsStaffMember.CheckCurrentLeaveCount: for each location the staff member works at, how many of its
+-- current staff are unavailable at some time in the period, beside the location's MaxLeaveAllow
+CREATE PROCEDURE dbo.sp_CurrentOnLeaveCount
+    @StaffID int,
+    @StartDateTime datetime,
+    @EndDateTime datetime
+AS
+SELECT l.pkLocationID, l.LocationName, l.MaxLeaveAllow,
+    (SELECT COUNT(DISTINCT a.fkStaffID) FROM tbl_VERSStaffMemberAvailability a
+        INNER JOIN tbl_VERSLocationStaff o ON o.fkStaffID = a.fkStaffID
+        INNER JOIN tbl_VERSStaffMember s ON s.pkStaffID = a.fkStaffID
+        WHERE o.fkLocationID = l.pkLocationID AND s.Archive = 0
+        AND a.UnavailableStart <= @EndDateTime AND a.UnavailableEnd >= @StartDateTime) AS OnLeaveCount
+FROM tbl_VERSLocationStaff ls INNER JOIN tbl_VERSLocation l ON l.pkLocationID = ls.fkLocationID
+WHERE ls.fkStaffID = @StaffID
+ORDER BY l.LocationName
+GO
+
+-- wsStaffMember.GetAvailableStaff and Roster.aspx.vb: current staff of the roster's location who are
+-- not on this shift of the roster day already, not unavailable and not rostered elsewhere between
+-- @StartTime and @EndTime (no time given: not checked); whose name holds @FullName, whose Casual flag
+-- is @Casual, and coordinators only for a coordinator shift. Home-location staff first.
+CREATE PROCEDURE dbo.sp_GetAvailableStaffMembers
+    @WeekNum int,
+    @RosterID int,
+    @ShiftID int,
+    @WeekDay int,
+    @FullName nvarchar(255) = '',
+    @StartTime nvarchar(50) = '',
+    @EndTime nvarchar(50) = '',
+    @CoordinatorShift bit = 0,
+    @Casual bit = 0
+AS
+BEGIN
+    DECLARE @Start datetime, @End datetime
+    IF ISNULL(@StartTime, '') <> '' AND ISNULL(@EndTime, '') <> ''
+    BEGIN
+        SET @Start = @StartTime
+        SET @End = @EndTime
+    END
+    SELECT s.pkStaffID, s.FirstName, s.LastName, s.FirstName + ' ' + s.LastName AS FullName, s.EmployeeID, s.AccessLevel, s.IsCoordinator, s.Casual
+    FROM tbl_VERSStaffMember s
+    INNER JOIN tbl_VERSLocationStaff ls ON ls.fkStaffID = s.pkStaffID
+    INNER JOIN tbl_VERSRoster r ON r.fkLocationID = ls.fkLocationID
+    WHERE r.pkRosterID = @RosterID AND s.Archive = 0
+    AND ISNULL(s.Casual, 0) = ISNULL(@Casual, 0)
+    AND (ISNULL(@CoordinatorShift, 0) = 0 OR s.IsCoordinator = 1)
+    AND (ISNULL(@FullName, '') = '' OR s.FirstName + ' ' + s.LastName LIKE '%' + @FullName + '%' OR s.LastName + ', ' + s.FirstName LIKE '%' + @FullName + '%')
+    AND NOT EXISTS (SELECT 1 FROM tbl_VERSRosterShift rs WHERE rs.fkRosterID = @RosterID AND rs.WeekNum = @WeekNum
+        AND rs.WeekDay = @WeekDay AND rs.fkShiftID = @ShiftID AND rs.fkStaffID = s.pkStaffID)
+    AND (@Start IS NULL OR (NOT EXISTS (SELECT 1 FROM tbl_VERSStaffMemberAvailability a WHERE a.fkStaffID = s.pkStaffID
+        AND a.UnavailableStart <= @End AND a.UnavailableEnd >= @Start)
+        AND dbo.udf_StaffIsWorking(s.pkStaffID, @Start, @End) = 0))
+    ORDER BY ls.IsDefault DESC, s.LastName, s.FirstName
+END
+GO
+
+-- The rules the roster checks read (wsRosterValidation: sp_CheckRosterWeekendShifts,
+-- sp_CheckStaffHoursCompleted, sp_CheckShiftAccessLevel), by pkRuleID: ManageRules may rename them
+SET IDENTITY_INSERT dbo.tbl_VERSRules ON
+INSERT INTO dbo.tbl_VERSRules (pkRuleID, RuleName, RuleValue) VALUES (1, 'Weekend shifts required per roster', '1')
+INSERT INTO dbo.tbl_VERSRules (pkRuleID, RuleName, RuleValue) VALUES (2, 'Hours required per day at full time', '8')
+INSERT INTO dbo.tbl_VERSRules (pkRuleID, RuleName, RuleValue) VALUES (3, 'Minimum access level on each shift', '1')
+SET IDENTITY_INSERT dbo.tbl_VERSRules OFF
+GO
+
+-- Rosters (issue 7): the roster list, the weekly roster's shifts, roster slots and the roster checks.
+
+-- SystemRosters.aspx.vb: one page of rosters with their location, sorted by column @SortBy (1-5) in
+-- @SortOrder (1 / -1); @ReqCriteria is the page's WHERE text; the count of all matches in @TotalRecords
+CREATE PROCEDURE dbo.sp_Get_SystemRosters_By_Page
+    @ReqCriteria nvarchar(1000) = '',
+    @SortBy int = 1,
+    @SortOrder int = 1,
+    @CurrentPage int = 1,
+    @PageSize int = 10,
+    @TotalRecords int = 0 OUTPUT
+AS
+BEGIN
+    DECLARE @From nvarchar(1200), @Order nvarchar(100), @sql nvarchar(4000)
+    SET @From = ' FROM tbl_VERSRoster INNER JOIN tbl_VERSLocation ON tbl_VERSLocation.pkLocationID = tbl_VERSRoster.fkLocationID ' + ISNULL(@ReqCriteria, '')
+    SET @sql = N'SELECT @Total = COUNT(*)' + @From
+    EXEC sp_executesql @sql, N'@Total int OUTPUT', @Total = @TotalRecords OUTPUT
+    IF @CurrentPage < 1 SET @CurrentPage = 1
+    SET @Order = CASE @SortBy WHEN 2 THEN 'LocationName' WHEN 3 THEN 'RosterName' WHEN 4 THEN 'StartDate' WHEN 5 THEN 'EndDate' ELSE 'pkRosterID' END
+        + CASE WHEN @SortOrder < 0 THEN ' DESC' ELSE ' ASC' END
+    SET @sql = 'SELECT pkRosterID, LocationName, RosterName, StartDate, EndDate, Archive FROM (SELECT ROW_NUMBER() OVER (ORDER BY ' + @Order
+        + ', pkRosterID) AS RowNum, pkRosterID, LocationName, RosterName, StartDate, EndDate, tbl_VERSRoster.Archive' + @From
+        + ') AS p WHERE RowNum > ' + CAST((@CurrentPage - 1) * @PageSize AS nvarchar(10)) + ' AND RowNum <= ' + CAST(@CurrentPage * @PageSize AS nvarchar(10)) + ' ORDER BY RowNum'
+    EXEC (@sql)
+END
+GO
+
+-- Roster.aspx.vb: one row per current shift of the roster's location, in start-time order;
+-- @ViewType 1 keeps the shifts that run on a weekday (1-5), 2 those that run on Saturday or Sunday
+CREATE PROCEDURE dbo.sp_Get_ShiftTimes_ByDayView
+    @RosterID int,
+    @ViewType int = NULL
+AS
+SELECT ls.fkLocationID, ls.pkShiftID AS fkShiftID, ls.MinNoOfStaff, ls.MaxNoOfStaff, ls.StartTime, ls.EndTime, ls.IsCoordinatorShift,
+    LTRIM(RIGHT(CONVERT(varchar(20), ls.StartTime, 100), 7)) + ' - ' + LTRIM(RIGHT(CONVERT(varchar(20), ls.EndTime, 100), 7)) AS ShiftTime
+FROM tbl_VERSLocationShift ls INNER JOIN tbl_VERSRoster r ON r.fkLocationID = ls.fkLocationID
+WHERE r.pkRosterID = @RosterID AND ls.IsCurrent = 1
+AND (ISNULL(@ViewType, 0) NOT IN (1, 2) OR EXISTS (SELECT 1 FROM tbl_VERSDayShift ds WHERE ds.fkShiftID = ls.pkShiftID
+    AND ((@ViewType = 1 AND ds.WeekDay <= 5) OR (@ViewType = 2 AND ds.WeekDay >= 6))))
+ORDER BY ls.StartTime, ls.pkShiftID
+GO
+
+-- wsStaffMember.AddStaffToRosterShift: puts a staff member in a slot of a shift on one day of a
+-- roster week, unless the shift already holds its maximum or this person (no row is then added)
+CREATE PROCEDURE dbo.sp_AddNewRosterShift
+    @RosterID int,
+    @SlotNo int,
+    @ShiftID int,
+    @WeekNum int,
+    @WeekDay int,
+    @StaffID int
+AS
+INSERT INTO tbl_VERSRosterShift (fkRosterID, fkStaffID, fkShiftID, WeekNum, WeekDay, SlotNo)
+SELECT @RosterID, @StaffID, @ShiftID, @WeekNum, @WeekDay, @SlotNo
+FROM tbl_VERSLocationShift
+WHERE pkShiftID = @ShiftID
+AND ISNULL(MaxNoOfStaff, 0) > (SELECT COUNT(*) FROM tbl_VERSRosterShift WHERE fkRosterID = @RosterID AND fkShiftID = @ShiftID AND WeekNum = @WeekNum AND WeekDay = @WeekDay)
+AND NOT EXISTS (SELECT 1 FROM tbl_VERSRosterShift WHERE fkRosterID = @RosterID AND fkShiftID = @ShiftID AND WeekNum = @WeekNum AND WeekDay = @WeekDay AND fkStaffID = @StaffID)
+GO
+
+-- wsStaffMember.DeleteStaffFromRosterShift: takes a staff member off a shift on one day of a roster week
+CREATE PROCEDURE dbo.sp_DeleteRosterShift
+    @RosterID int,
+    @ShiftID int,
+    @WeekNum int,
+    @WeekDay int,
+    @StaffID int
+AS
+DELETE FROM tbl_VERSRosterShift
+WHERE fkRosterID = @RosterID AND fkShiftID = @ShiftID AND WeekNum = @WeekNum AND WeekDay = @WeekDay AND fkStaffID = @StaffID
+GO
+
+-- wsRosterValidation: part-time staff (FTE under 1) of the roster's location with fewer weekend
+-- shifts (Saturday, Sunday) in the roster than rule 1 asks
+CREATE PROCEDURE dbo.sp_CheckRosterWeekendShifts
+    @RosterID int
+AS
+SELECT s.pkStaffID, s.FirstName, s.LastName
+FROM tbl_VERSStaffMember s
+INNER JOIN tbl_VERSLocationStaff ls ON ls.fkStaffID = s.pkStaffID
+INNER JOIN tbl_VERSRoster r ON r.fkLocationID = ls.fkLocationID
+WHERE r.pkRosterID = @RosterID AND s.Archive = 0 AND s.FTE < 1
+AND (SELECT COUNT(*) FROM tbl_VERSRosterShift rs WHERE rs.fkRosterID = @RosterID AND rs.fkStaffID = s.pkStaffID AND rs.WeekDay >= 6)
+    < (SELECT CAST(RuleValue AS int) FROM tbl_VERSRules WHERE pkRuleID = 1)
+ORDER BY s.LastName, s.FirstName
+GO
+
+-- wsRosterValidation: staff rostered on that day of that roster week for fewer hours than rule 2
+-- asks of full-time staff, in proportion to their FTE (none: full time)
+CREATE PROCEDURE dbo.sp_CheckStaffHoursCompleted
+    @RosterID int,
+    @WeekNum int,
+    @WeekDay int
+AS
+SELECT s.pkStaffID, s.FirstName, s.LastName
+FROM tbl_VERSStaffMember s
+WHERE s.pkStaffID IN (SELECT fkStaffID FROM tbl_VERSRosterShift WHERE fkRosterID = @RosterID AND WeekNum = @WeekNum AND WeekDay = @WeekDay)
+AND (SELECT SUM(DATEDIFF(minute, ls.StartTime, ls.EndTime) + CASE WHEN ls.EndTime <= ls.StartTime THEN 1440 ELSE 0 END)
+    FROM tbl_VERSRosterShift rs INNER JOIN tbl_VERSLocationShift ls ON ls.pkShiftID = rs.fkShiftID
+    WHERE rs.fkRosterID = @RosterID AND rs.WeekNum = @WeekNum AND rs.WeekDay = @WeekDay AND rs.fkStaffID = s.pkStaffID)
+    < (SELECT CAST(RuleValue AS float) * 60 FROM tbl_VERSRules WHERE pkRuleID = 2) * ISNULL(s.FTE, 1)
+ORDER BY s.LastName, s.FirstName
+GO
+
+-- wsRosterValidation: the staff of each shift on a roster day that has nobody at the access level
+-- rule 3 asks, with the shift, the week and the weekday
+CREATE PROCEDURE dbo.sp_CheckShiftAccessLevel
+    @RosterID int
+AS
+SELECT s.pkStaffID, s.FirstName, s.LastName,
+    LTRIM(RIGHT(CONVERT(varchar(20), ls.StartTime, 100), 7)) + ' - ' + LTRIM(RIGHT(CONVERT(varchar(20), ls.EndTime, 100), 7)) AS ShiftTime,
+    rs.WeekNum, rs.WeekDay, CAST(ru.RuleValue AS int) AS MinAccessLevel
+FROM tbl_VERSRosterShift rs
+INNER JOIN tbl_VERSStaffMember s ON s.pkStaffID = rs.fkStaffID
+INNER JOIN tbl_VERSLocationShift ls ON ls.pkShiftID = rs.fkShiftID
+INNER JOIN tbl_VERSRules ru ON ru.pkRuleID = 3
+WHERE rs.fkRosterID = @RosterID
+AND NOT EXISTS (SELECT 1 FROM tbl_VERSRosterShift rs2 INNER JOIN tbl_VERSStaffMember s2 ON s2.pkStaffID = rs2.fkStaffID
+    WHERE rs2.fkRosterID = @RosterID AND rs2.fkShiftID = rs.fkShiftID AND rs2.WeekNum = rs.WeekNum AND rs2.WeekDay = rs.WeekDay
+    AND s2.AccessLevel >= CAST(ru.RuleValue AS int))
+ORDER BY rs.WeekNum, rs.WeekDay, ls.StartTime, s.LastName, s.FirstName
+GO

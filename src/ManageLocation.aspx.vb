@@ -115,6 +115,7 @@ Public Class ManageLocation
             End If
         Next
 
+        If strWeekdays = "" Then Exit Function
         ' Drops the trailing comma, so ticking Monday, Wednesday and Friday stores "1,3,5".
         objLShift.Weekdays = Left(strWeekdays, Len(strWeekdays) - 1)
 

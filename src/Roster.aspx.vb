@@ -137,9 +137,8 @@ Public Class Roster
             ' gives 7.
             intNumDays = DateDiff("d", objDateFormat.CorrectFormat(hdnSDate.Value), dtEndDate.AddDays(1))
             If intNumDays > 7 Then
-                ' The / operator gives a Double, so the field can hold a fraction: 10 days
-                ' stores "1.42857142857143".
-                hdnMaxPages.Value = CStr(intNumDays / 7)
+                ' Whole weeks only: 10 days stores 1.
+                hdnMaxPages.Value = CStr(intNumDays \ 7)
             Else
                 hdnMaxPages.Value = CStr(1)
             End If
@@ -147,9 +146,8 @@ Public Class Roster
             ' Days left over after whole weeks; the last page shows only these.
             hdnRemainder.Value = CStr(intNumDays Mod 7)
 
-            ' CInt rounds the stored quotient to the nearest whole number. For 10 days that is
-            ' 1, and the remainder of 3 below adds a second page. For 14 days it is 2 with
-            ' remainder 0, so there are 2 pages.
+            ' For 10 days that is 1, and the remainder of 3 below adds a second page. For 14
+            ' days it is 2 with remainder 0, so there are 2 pages.
             intTotalRecords = CInt(hdnMaxPages.Value)
 
             If intNumDays > 7 Then
@@ -252,7 +250,7 @@ Public Class Roster
         For intWeekcount = 0 To ds.Tables(0).Rows.Count - 1
             ' Weekday of the roster start. Each page starts a whole number of weeks later, so
             ' this is also the weekday of the page's first column.
-            intDayNo = Weekday(dtTempDate, FirstDayOfWeek.Monday)
+            intDayNo = Weekday(dtTempDate, Microsoft.VisualBasic.FirstDayOfWeek.Monday)
 
             If blnIsCoordinatorShift = False Then
                 If Not IsDBNull(ds.Tables(0).Rows(intWeekcount)("IsCoordinatorShift")) Then
@@ -276,7 +274,8 @@ Public Class Roster
             tblRoster.Rows.Add(New System.Web.UI.HtmlControls.HtmlTableRow)
 
             Dim intCt As Integer
-            For intCt = 1 To 7
+            ' Up to seven days, fewer on a last page that ends with the roster.
+            For intCt = 1 To Math.Min(7, DateDiff("d", dtTempDate, objDateFormat.CorrectFormat(hdnEDate.Value)) + 1 - (intPageNum - 1) * 7)
                 If DayShiftExists(intShiftID, intDayNo) = True Then
                     Call InitialiseDefaultData(intShiftID, intDayNo, intCt, intMinStaff, strStartTime, strEndTime, blnIsCoordinatorShift)
                 End If
@@ -464,11 +463,11 @@ Public Class Roster
         ' Two header rows: pass 0 writes day names and dates, pass 1 writes the note editors.
         For intCounter = 0 To 1
             'create rows for the schedule table
-            intWeekDay = Weekday(StartDate, FirstDayOfWeek.Monday)
+            intWeekDay = Weekday(StartDate, Microsoft.VisualBasic.FirstDayOfWeek.Monday)
             tblRoster.Rows.Add(New System.Web.UI.HtmlControls.HtmlTableRow)
             Dim intCt As Integer
 
-            For intCt = 0 To 7
+            For intCt = 0 To intWeek
                 If intCounter = 0 Then
                     'Display WeekDay Names Here
                     If intCt = 0 Then 'column 0 displays just blank
@@ -488,7 +487,7 @@ Public Class Roster
                         lblDate.CssClass = "bold1"
                         ' The date span id uses the weekday number (Monday = 1), so the ids
                         ' are unique within one week.
-                        lblDate.Text = WeekdayName(intWeekDay, False, FirstDayOfWeek.Monday) & "<br><span id=" & """" & "lblDate" & intWeekDay & """" & " class=" & """" & "style1" & """" & ">" & objDateFormat.DisplayShortFormat(StartDate.AddDays(intCt - 1)) & "</span>"
+                        lblDate.Text = WeekdayName(intWeekDay, False, Microsoft.VisualBasic.FirstDayOfWeek.Monday) & "<br><span id=" & """" & "lblDate" & intWeekDay & """" & " class=" & """" & "style1" & """" & ">" & objDateFormat.DisplayShortFormat(StartDate.AddDays(intCt - 1)) & "</span>"
                         tblRoster.Rows(tblRoster.Rows.Count - 1).Cells.Add(New System.Web.UI.HtmlControls.HtmlTableCell)
                         tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intCt).Align = "center"
                         tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intCt).VAlign = "middle"
@@ -618,7 +617,7 @@ Public Class Roster
         Dim intWeekcount, intRows As Integer
         For intWeekcount = 0 To intCount - 1
             ' Each shift row restarts at the weekday of the page's first day.
-            intWeekDay = Weekday(StartDate, FirstDayOfWeek.Monday)
+            intWeekDay = Weekday(StartDate, Microsoft.VisualBasic.FirstDayOfWeek.Monday)
             intLocationID = ds.Tables(0).Rows(intWeekcount)("fkLocationID")
             intShiftID = ds.Tables(0).Rows(intWeekcount)("fkShiftID")
             intMinStaff = ds.Tables(0).Rows(intWeekcount)("MinNoOfStaff")

@@ -108,7 +108,7 @@ Public Class wsRosterValidation
                                      "<pkStaffID>" & dsStaff.Tables(0).Rows(k)("pkStaffID") & "</pkStaffID>" & _
                                      "<FirstName>" & dsStaff.Tables(0).Rows(k)("FirstName") & "</FirstName>" & _
                                      "<LastName>" & dsStaff.Tables(0).Rows(k)("LastName") & "</LastName>" & _
-                                     "<WeekPeriod>(Week " & x & " - " & WeekdayName(i) & ")</WeekPeriod>" & _
+                                     "<WeekPeriod>(Week " & x & " - " & WeekdayName(i, False, FirstDayOfWeek.Monday) & ")</WeekPeriod>" & _
                                      "<ErrorMessage>The following staff did not complete their required hours!</ErrorMessage>" & _
                                    "</Table>" & _
                                    "</HoursCompleted>"
@@ -140,7 +140,7 @@ Public Class wsRosterValidation
                         "<pkStaffID>" & dsStaff.Tables(0).Rows(i)("pkStaffID") & "</pkStaffID>" & _
                         "<FirstName>" & dsStaff.Tables(0).Rows(i)("FirstName") & "</FirstName>" & _
                         "<LastName>" & dsStaff.Tables(0).Rows(i)("LastName") & "</LastName>" & _
-                        "<WeekPeriod>" & dsStaff.Tables(0).Rows(i)("ShiftTime") & " (Week " & dsStaff.Tables(0).Rows(i)("WeekNum") & " - " & WeekdayName(CType(dsStaff.Tables(0).Rows(i)("WeekDay"), Integer)) & ")</WeekPeriod>" & _
+                        "<WeekPeriod>" & dsStaff.Tables(0).Rows(i)("ShiftTime") & " (Week " & dsStaff.Tables(0).Rows(i)("WeekNum") & " - " & WeekdayName(CType(dsStaff.Tables(0).Rows(i)("WeekDay"), Integer), False, FirstDayOfWeek.Monday) & ")</WeekPeriod>" & _
                         "<ErrorMessage>The following shifts does not contain a level " & dsStaff.Tables(0).Rows(i)("MinAccessLevel") & " or above staff.</ErrorMessage></Table>"
         Next
         dsStaff = Nothing
@@ -204,7 +204,7 @@ Public Class wsRosterValidation
                                                 "<pkStaffID>" & dsStaff.Tables(0).Rows(i)("pkStaffID") & "</pkStaffID>" & _
                                                 "<FirstName>" & dsStaff.Tables(0).Rows(i)("FirstName") & "</FirstName>" & _
                                                 "<LastName>" & dsStaff.Tables(0).Rows(i)("LastName") & "</LastName>" & _
-                                                "<WeekPeriod>(Week " & y & " - " & WeekdayName(q) & ")</WeekPeriod>" & _
+                                                "<WeekPeriod>(Week " & y & " - " & WeekdayName(q, False, FirstDayOfWeek.Monday) & ")</WeekPeriod>" & _
                                                 "<ErrorMessage>The following staff did not complete their required hours!</ErrorMessage>" & _
                                                 "</Table></HoursCompleted>"
 
@@ -226,7 +226,7 @@ Public Class wsRosterValidation
                             "<pkStaffID>" & dsStaff.Tables(0).Rows(i)("pkStaffID") & "</pkStaffID>" & _
                             "<FirstName>" & dsStaff.Tables(0).Rows(i)("FirstName") & "</FirstName>" & _
                             "<LastName>" & dsStaff.Tables(0).Rows(i)("LastName") & "</LastName>" & _
-                            "<WeekPeriod>" & dsStaff.Tables(0).Rows(i)("ShiftTime") & " (Week " & dsStaff.Tables(0).Rows(i)("WeekNum") & " - " & WeekdayName(CType(dsStaff.Tables(0).Rows(i)("WeekDay"), Integer)) & ")</WeekPeriod>" & _
+                            "<WeekPeriod>" & dsStaff.Tables(0).Rows(i)("ShiftTime") & " (Week " & dsStaff.Tables(0).Rows(i)("WeekNum") & " - " & WeekdayName(CType(dsStaff.Tables(0).Rows(i)("WeekDay"), Integer), False, FirstDayOfWeek.Monday) & ")</WeekPeriod>" & _
                             "<ErrorMessage>The following shifts does not contain a level " & dsStaff.Tables(0).Rows(i)("MinAccessLevel") & " or above staff.</ErrorMessage>" & _
                         "</Table>" & _
                         "</AccessLevel>"
@@ -256,6 +256,10 @@ Public Class wsRosterValidation
         End If
 
         ds = SqlHelper.ExecuteDataset(strConnect, CommandType.Text, strSQL)
+        ' The rows come in no set order; sorted by EndDate, the last one kept is the last to end.
+        ds.Tables(0).DefaultView.Sort = "EndDate"
+        ds.Tables.Add(ds.Tables(0).DefaultView.ToTable("Sorted"))
+        ds.Tables.RemoveAt(0)
 
         For i = 0 To ds.Tables(0).Rows.Count - 1
             strXML = "<NewDataSet><Table>" & _

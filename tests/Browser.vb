@@ -14,9 +14,11 @@ Public Class Browser
     Public Html As String
     Public Url As Uri
 
-    Public Sub New()
+    ''' <summary>With a user agent, Mono also writes the validators' browser script.</summary>
+    Public Sub New(Optional ByVal strUserAgent As String = Nothing)
         Dim objHandler As New HttpClientHandler With {.CookieContainer = New CookieContainer()}
         objClient = New HttpClient(objHandler) With {.BaseAddress = New Uri(BaseUrl)}
+        If strUserAgent IsNot Nothing Then objClient.DefaultRequestHeaders.UserAgent.ParseAdd(strUserAgent)
     End Sub
 
     Public Function [Get](ByVal strPath As String) As String
