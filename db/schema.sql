@@ -628,3 +628,33 @@ AND NOT EXISTS (SELECT 1 FROM tbl_VERSRosterShift rs2 INNER JOIN tbl_VERSStaffMe
     AND s2.AccessLevel >= CAST(ru.RuleValue AS int))
 ORDER BY rs.WeekNum, rs.WeekDay, ls.StartTime, s.LastName, s.FirstName
 GO
+
+-- One page of events (CalendarModule, events.aspx): @ReqCriteria is a WHERE fragment ('' or starting
+-- with Where) over tbl_EventCalendar, tbl_EventCategory and tbl_EventPublish; sort numbers 1 EventID,
+-- 2 EventTitle, 3 CategoryTitle, 4 EventStartDate, 5 EventEndDate, 6 EventPublish; @SortOrder -1 descends.
+CREATE PROCEDURE dbo.sp_Get_Events_By_Page
+    @ReqCriteria nvarchar(max), @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int, @TotalRecords int OUTPUT
+AS
+BEGIN
+    SET NOCOUNT ON
+    DECLARE @From nvarchar(max), @Order nvarchar(100), @First int, @Sql nvarchar(max)
+    SET @From = ' FROM tbl_EventCalendar LEFT OUTER JOIN tbl_EventCategory ON tbl_EventCategory.CategoryID = tbl_EventCalendar.CategoryID'
+    SET @Order = 'tbl_EventCalendar.EventID'
+    IF @SortBy = 2 SET @Order = 'tbl_EventCalendar.EventTitle'
+    IF @SortBy = 3 SET @Order = 'tbl_EventCategory.CategoryTitle'
+    IF @SortBy = 4 SET @Order = 'tbl_EventCalendar.EventStartDate'
+    IF @SortBy = 5 SET @Order = 'tbl_EventCalendar.EventEndDate'
+    IF @SortBy = 6 SET @Order = 'tbl_EventCalendar.EventPublish'
+    IF @SortOrder = -1 SET @Order = @Order + ' DESC'
+    SET @Order = @Order + ', tbl_EventCalendar.EventID'
+    SET @From = @From + ' WHERE tbl_EventCalendar.EventID IN (SELECT tbl_EventCalendar.EventID' + @From
+        + ' LEFT OUTER JOIN tbl_EventPublish ON tbl_EventPublish.EventID = tbl_EventCalendar.EventID ' + ISNULL(@ReqCriteria, '') + ')'
+    IF @CurrentPage < 1 SET @CurrentPage = 1
+    SET @First = (@CurrentPage - 1) * @PageSize
+    SET @Sql = 'SELECT @Total = COUNT(*)' + @From
+    EXEC sp_executesql @Sql, N'@Total int OUTPUT', @Total = @TotalRecords OUTPUT
+    SET @Sql = 'SELECT EventID, EventTitle, CategoryTitle, EventStartDate, EventEndDate, EventPublish, EventFile1, UserName FROM (SELECT tbl_EventCalendar.EventID, tbl_EventCalendar.EventTitle, ISNULL(tbl_EventCategory.CategoryTitle, '''') AS CategoryTitle, tbl_EventCalendar.EventStartDate, tbl_EventCalendar.EventEndDate, tbl_EventCalendar.EventPublish, tbl_EventCalendar.EventFile1, tbl_EventCalendar.UserName, ROW_NUMBER() OVER (ORDER BY ' + @Order + ') AS RowNo'
+        + @From + ') AS EventPage WHERE RowNo > ' + CAST(@First AS nvarchar(12)) + ' AND RowNo <= ' + CAST(@First + @PageSize AS nvarchar(12)) + ' ORDER BY RowNo'
+    EXEC (@Sql)
+END
+GO

@@ -321,7 +321,7 @@ Public Class EventsManager
             txtEventID.Value = rsData("EventID")
             txtEventTitle.Value = rsData("EventTitle")
             For intField = 0 To selCategory.Items.Count - 1
-                If selCategory.Items(intField).Value = rsData("CategoryID") Then
+                If selCategory.Items(intField).Value = "" & rsData("CategoryID") Then
                     selCategory.SelectedIndex = intField
                 End If
             Next
@@ -413,7 +413,7 @@ Public Class EventsManager
                     Case "image/gif", "image/pjpeg", "image/jpeg"
 
                         intField1 = objFile.ContentLength
-                        Dim bytStream(intField1) As Byte
+                        Dim bytStream(intField1 - 1) As Byte
 
                         strFile = objFile.FileName
                         intLength = Len(strFile)
@@ -422,6 +422,7 @@ Public Class EventsManager
 
                         objStream = objFile.InputStream
                         objStream.Read(bytStream, 0, intField1)
+                        objStream.Position = 0
                         strImage = System.Drawing.Image.FromStream(objStream)
                         intField2 = strImage.Width
                         intField3 = strImage.Height

@@ -175,13 +175,13 @@ Partial Public Class eventcategories
 
             Vals = "(@CategoryTitle, @CategoryDesc)"
 
-            ' The new CategoryID is not read back, so hdnCategoryID stays as it was after this
-            ' insert.
             strSQL = "Insert Into tbl_EventCategory " & Cols & " Values " & Vals
 
         End If
 
         Dim intRows As Integer = SqlHelper.ExecuteNonQuery(strConnect, CommandType.Text, strSQL, sqlArray)
+        ' A new category's ID is read back, so that its publishing rows are written under it.
+        If Not IsNumeric(hdnCategoryID.Value) Then hdnCategoryID.Value = SqlHelper.ExecuteDataset(strConnect, CommandType.Text, "Select Max(CategoryID) From tbl_EventCategory Where CategoryTitle = @CategoryTitle", New SqlParameter("@CategoryTitle", SqlDbType.NVarChar, 100) With {.Value = txtCategoryName.Value}).Tables(0).Rows(0)(0)
 
 
     End Function

@@ -10,7 +10,7 @@ Public Class Browser
     Public Const BaseUrl As String = "http://127.0.0.1:8080/"
     Public Const ConnectionString As String = "Data Source=127.0.0.1,1433;Initial Catalog=ERS;User ID=ers;Password=ers;"
     Public Shared ReadOnly RepositoryRoot As String = FindRoot()
-    Private ReadOnly objClient As HttpClient
+    Public ReadOnly objClient As HttpClient
     Public Html As String
     Public Url As Uri
 

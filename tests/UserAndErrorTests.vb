@@ -50,7 +50,7 @@ Public Class UserAndErrorTests
 
         Dim strHtml As String = objBrowser.Get("user_list.aspx")
         Assert.Contains("Zed" & strName & ", Anna", strHtml)
-        Assert.Contains("cmdSelect(this, '" & intUserID & "', 'Zed" & strName & ", Anna');", strHtml)
+        Assert.Contains("cmdSelect(this, '" & intUserID & "', 'Zed" & strName & ", Anna');", Net.WebUtility.HtmlDecode(strHtml))
         Assert.DoesNotContain("Zed" & strName, objBrowser.Get("user_list.aspx?del=1&userid=" & intUserID))
         Assert.Null(UserID(strName))
     End Sub

@@ -10,7 +10,7 @@
 '  Names      dbo. prefixes, [bracketed] names, #temp tables; names compare without regard to case.
 '  Types      int, bigint, smallint, tinyint, bit, float, real, decimal/numeric(p,s), money, datetime,
 '             smalldatetime, date, char/nchar/varchar/nvarchar(n|max), text, ntext, uniqueidentifier,
-'             image, varbinary. Text compares and LIKEs without regard to case; bit takes 1 and 0.
+'             image, varbinary. Text compares and LIKEs without regard to case (a number LIKEs as its text); bit takes 1 and 0.
 '  DDL        CREATE TABLE (IDENTITY(s,i), DEFAULT, NULL/NOT NULL, PRIMARY KEY, UNIQUE, FOREIGN KEY,
 '             CHECK), ALTER TABLE ... ADD, CREATE INDEX, CREATE VIEW, DROP, SET IDENTITY_INSERT,
 '             CREATE FUNCTION name(@a type, ...) RETURNS type AS BEGIN RETURN expr END (scalar only),
@@ -79,6 +79,10 @@ Module Program
             CREATE OPERATOR + (LEFTARG = text, RIGHTARG = text, FUNCTION = tsql_concat);
             CREATE OPERATOR + (LEFTARG = timestamp, RIGHTARG = numeric, FUNCTION = tsql_adddays);
             CREATE OPERATOR - (LEFTARG = timestamp, RIGHTARG = numeric, FUNCTION = tsql_subdays);
+            END IF; END$$",
+        "CREATE OR REPLACE FUNCTION tsql_intlike(integer, text) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT CAST($1 AS text) LIKE $2'",
+        "DO $$BEGIN IF NOT EXISTS (SELECT 1 FROM pg_operator WHERE oprname = '~~' AND oprleft = 'integer'::regtype) THEN
+            CREATE OPERATOR ~~ (LEFTARG = integer, RIGHTARG = text, FUNCTION = tsql_intlike);
             END IF; END$$"}
 
     Function Main(args As String()) As Integer
