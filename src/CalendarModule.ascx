@@ -1,5 +1,4 @@
 <%@ Control AutoEventWireup="false" Inherits="SyraBex.CalendarModule" %>
-<%@ Register TagPrefix="syr" Namespace="SyraBex" Assembly="SyraBex" %>
 <script type="text/javascript">
 var strCSortID = '<%# strCSortID %>';
 </script>
@@ -61,7 +60,7 @@ function CmdMonth(intDir) {
   <tr id="trEventsSearch" runat="server"><td>
     <table id="tblSearch" runat="server" cellspacing="0" cellpadding="2" width="100%">
       <tr><td class="bold1">Search <asp:TextBox id="txtKeyWords" runat="server" />
-        <syr:HtmlSelectKeepsItems id="lstUsing" runat="server"><option value="1">Any of the words</option><option value="2">The exact phrase</option></syr:HtmlSelectKeepsItems></td></tr>
+        <select id="lstUsing" runat="server"><option value="1">Any of the words</option><option value="2">The exact phrase</option></select></td></tr>
       <tr><td><asp:PlaceHolder id="plcCategories" runat="server" /></td></tr>
       <tr><td><asp:Button id="btnSearch" runat="server" Text="Search" /> <asp:Button id="btnSelectAll" runat="server" Text="Select all" /> <asp:Button id="btnClearAll" runat="server" Text="Clear all" /></td></tr>
     </table>

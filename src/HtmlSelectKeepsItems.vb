@@ -1,5 +1,5 @@
 ' Mono's HtmlSelect empties its items on DataBind even when it has no data source, where ASP.NET
-' keeps them. Markup uses this select where the code fills a select by hand and then binds it.
+' keeps them. Web.config's tagMapping makes every <select runat=server> one of these.
 Public Class HtmlSelectKeepsItems
     Inherits System.Web.UI.HtmlControls.HtmlSelect
 

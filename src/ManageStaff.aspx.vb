@@ -84,8 +84,6 @@ Public Class ManageStaff
             ifmAvailability.Attributes("src") = "StaffAvailability.aspx?StaffID=" & hdnStaffID.Value
         End If
 
-        ' Before the lists are filled: Mono's HtmlSelect empties its list on DataBind even with no DataSource.
-        Page.DataBind()
         CheckBoxLabels()
         Display_Location()
         Display_Rosters()
@@ -96,6 +94,7 @@ Public Class ManageStaff
 
 
 
+        Page.DataBind()
 
     End Sub
     Public Function SaveStaffDetails()

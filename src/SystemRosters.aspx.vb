@@ -133,11 +133,10 @@ Public Class SystemRosters
          tblPager.Visible = False
       End If
 
+        Setup_Locations()
         dgRosters.Attributes("style") = "border: none"
 
       Page.DataBind()
-        ' After DataBind: Mono's HtmlSelect empties its list on DataBind even with no DataSource.
-        Setup_Locations()
 
    End Sub
 

@@ -1,5 +1,4 @@
 <%@ Page AutoEventWireup="false" Inherits="SyraBex.EventsManager" %>
-<%@ Register TagPrefix="syr" Namespace="SyraBex" Assembly="SyraBex" %>
 <html>
 <head><title>Event</title>
 <link rel="stylesheet" type="text/css" href="../../styles.css">
@@ -29,7 +28,7 @@ function cmdDeleteImage(strEventID, intMode) {
   <p class="heading3">Event <asp:Label id="lblReadonly" runat="server" /></p>
   <table>
     <tr><td class="bold1">Event ID</td><td><input type="text" id="txtEventID" runat="server" readonly size="8"></td>
-        <td class="bold1">Category</td><td><syr:HtmlSelectKeepsItems id="selCategory" runat="server" /></td></tr>
+        <td class="bold1">Category</td><td><select id="selCategory" runat="server"></select></td></tr>
     <tr><td class="bold1">Title</td><td colspan="3"><input type="text" id="txtEventTitle" runat="server" size="60"></td></tr>
     <tr><td class="bold1">Entered</td><td><input type="text" id="txtEnteredDate" runat="server" readonly size="12"></td>
         <td class="bold1">Last edit</td><td><input type="text" id="txtReviewDate" runat="server" readonly size="12"></td></tr>
