@@ -76,4 +76,14 @@ Public Module Database
             Return cmd.ExecuteScalar()
         End Using
     End Function
+
+    ''' <summary>Inserts a row and returns its new identity.</summary>
+    Public Function NewID(ByVal strSQL As String, ByVal ParamArray arrValues() As Object) As Integer
+        Return CInt(Scalar(strSQL & "; SELECT SCOPE_IDENTITY()", arrValues))
+    End Function
+
+    ''' <summary>A short unique text, so that a test's rows do not meet another run's.</summary>
+    Public Function Tag() As String
+        Return Guid.NewGuid().ToString("N").Substring(0, 8)
+    End Function
 End Module

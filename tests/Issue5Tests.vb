@@ -3,10 +3,6 @@ Imports System.Text.RegularExpressions
 ''' <summary>Locations and their shifts: Location, ManageLocation, LocationShift, locationshift.asmx.</summary>
 Public Class LocationTests
 
-    Private Shared Function NewTag() As String
-        Return Guid.NewGuid().ToString("N").Substring(0, 10)
-    End Function
-
     Private Shared Function Field(ByVal objBrowser As Browser, ByVal strName As String) As String
         Return Browser.Attribute(Regex.Match(objBrowser.Html, "<input[^>]*name=""" & Regex.Escape(strName) & """[^>]*>").Value, "value")
     End Function
@@ -59,12 +55,12 @@ Public Class LocationTests
     Public Sub ListIsPagedAndSortingChangesTheOrder()
         Dim objBrowser As New Browser()
         objBrowser.LogOn()
-        Dim strTag As String = NewTag()
+        Dim strTag As String = Tag()
         Dim strA As String = "0" & strTag & "a", strB As String = "0" & strTag & "b"
         Dim intA As Integer = NewLocation(objBrowser, strA, "Z" & strTag)
         NewLocation(objBrowser, strB, "Y" & strTag)
         Do While CInt(Database.Scalar("SELECT COUNT(*) FROM tbl_VERSLocation")) <= 10
-            NewLocation(objBrowser, "P" & NewTag())
+            NewLocation(objBrowser, "P" & Tag())
         Loop
 
         objBrowser.Get("Location.aspx")
@@ -86,7 +82,7 @@ Public Class LocationTests
     Public Sub ArchiveHidesNothingFromAdministratorsButMarksTheRow()
         Dim objBrowser As New Browser()
         objBrowser.LogOn()
-        Dim strName As String = "0" & NewTag() & "c"
+        Dim strName As String = "0" & Tag() & "c"
         Dim intID As Integer = NewLocation(objBrowser, strName)
         objBrowser.Get("Location.aspx")
         Do Until objBrowser.Html.Contains(">" & strName & "<")
@@ -114,7 +110,7 @@ Public Class LocationTests
     Public Sub NewLocationKeepsItsIdAndIsLoadedAndUpdated()
         Dim objBrowser As New Browser()
         objBrowser.LogOn()
-        Dim strName As String = "L" & NewTag()
+        Dim strName As String = "L" & Tag()
         Dim intID As Integer = NewLocation(objBrowser, strName, "Springfield")
         Assert.Equal(strName, CStr(Database.Scalar("SELECT LocationName FROM tbl_VERSLocation WHERE pkLocationID = @p0", intID)))
         Assert.Equal(strName, CStr(Database.Scalar("SELECT ItemName FROM tbl_PublishingList WHERE ItemID = @p0", intID)))
@@ -134,7 +130,7 @@ Public Class LocationTests
     Public Sub ShiftIsAddedListedSortedPickedAndUpdated()
         Dim objBrowser As New Browser()
         objBrowser.LogOn()
-        Dim intID As Integer = NewLocation(objBrowser, "S" & NewTag())
+        Dim intID As Integer = NewLocation(objBrowser, "S" & Tag())
         objBrowser.Post(Shift("9:30 AM", "5:00 PM", 3, 1, 3))
         Dim intShiftID As Integer = CInt(Database.Scalar("SELECT pkShiftID FROM tbl_VERSLocationShift WHERE fkLocationID = @p0", intID))
 
@@ -163,7 +159,7 @@ Public Class LocationTests
     Public Sub TimeBoxesTakeHoursOneToTwelveAndMinutesUpTo59AndAShiftWithNoDayIsRefused()
         Dim objBrowser As New Browser("Mozilla/5.0")
         objBrowser.LogOn()
-        Dim intID As Integer = NewLocation(objBrowser, "V" & NewTag())
+        Dim intID As Integer = NewLocation(objBrowser, "V" & Tag())
         Assert.Matches("tBoxStartTime_rvalHours.minimumvalue = ""1"";[\s\S]*tBoxStartTime_rvalHours.maximumvalue = ""12""|tBoxStartTime_rvalHours.maximumvalue = ""12"";[\s\S]*tBoxStartTime_rvalHours.minimumvalue = ""1""", objBrowser.Html)
         Assert.Matches("tBoxEndTime_rvalMinutes.maximumvalue = ""59""", objBrowser.Html)
         Assert.Contains("<option value=""PM"">PM</option>", objBrowser.Html)
@@ -177,7 +173,7 @@ Public Class LocationTests
     Public Sub DeletingAShiftsLastDayRemovesTheShift()
         Dim objBrowser As New Browser()
         objBrowser.LogOn()
-        Dim intID As Integer = NewLocation(objBrowser, "D" & NewTag())
+        Dim intID As Integer = NewLocation(objBrowser, "D" & Tag())
         objBrowser.Post(Shift("7:00 AM", "3:00 PM", 2, 2, 4))
         Dim intShiftID As Integer = CInt(Database.Scalar("SELECT pkShiftID FROM tbl_VERSLocationShift WHERE fkLocationID = @p0", intID))
         objBrowser.Get("LocationShift.aspx?LocationID=" & intID)

@@ -3,14 +3,6 @@ Imports System.Text.RegularExpressions
 ''' <summary>Staff, their availability, absence types, rules, the staff service and contact selection.</summary>
 Public Class StaffTests
 
-    Private Shared Function Tag() As String
-        Return Guid.NewGuid().ToString("N").Substring(0, 8)
-    End Function
-
-    Private Shared Function NewID(ByVal strSQL As String, ByVal ParamArray arrValues() As Object) As Integer
-        Return CInt(Database.Scalar(strSQL & "; SELECT SCOPE_IDENTITY()", arrValues))
-    End Function
-
     Private Shared Function NewStaff(ByVal strLastName As String, Optional ByVal intLocationID As Integer = 0, Optional ByVal blnCasual As Boolean = False, Optional ByVal blnArchive As Boolean = False) As Integer
         Dim intStaffID As Integer = NewID("INSERT INTO tbl_VERSStaffMember (FirstName, LastName, Casual, Archive) VALUES ('Test', @p0, @p1, @p2)", strLastName, blnCasual, blnArchive)
         If intLocationID > 0 Then Database.Scalar("INSERT INTO tbl_VERSLocationStaff (fkStaffID, fkLocationID, IsDefault) VALUES (@p0, @p1, 1)", intStaffID, intLocationID)

@@ -4,14 +4,6 @@ Imports System.Text.RegularExpressions
 ''' and the roster-slot methods of wsStaffMember.asmx. Rosters start on Monday 03/04/2030.</summary>
 Public Class RosterTests
 
-    Private Shared Function Tag() As String
-        Return Guid.NewGuid().ToString("N").Substring(0, 8)
-    End Function
-
-    Private Shared Function NewID(ByVal strSQL As String, ByVal ParamArray arrValues() As Object) As Integer
-        Return CInt(Database.Scalar(strSQL & "; SELECT SCOPE_IDENTITY()", arrValues))
-    End Function
-
     Private Shared Function NewLocation() As Integer
         Return NewID("INSERT INTO tbl_VERSLocation (LocationName) VALUES (@p0)", "R7 " & Tag())
     End Function

@@ -8,7 +8,7 @@ Public Class EventTests
     Private Shared ReadOnly arrGif As Byte() = IO.File.ReadAllBytes(IO.Path.Combine(Browser.RepositoryRoot, "src", "images", "true1.gif"))
 
     Private Shared Function Unique(ByVal strPrefix As String) As String
-        Return strPrefix & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Return strPrefix & Database.Tag()
     End Function
 
     Private Shared Function US(ByVal datDate As Date) As String

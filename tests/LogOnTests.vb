@@ -2,7 +2,7 @@
 Public Class LogOnTests
 
     Private Shared Function NewUser(ByVal blnEnabled As Boolean) As String
-        Dim strName As String = "user" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim strName As String = "user" & Database.Tag()
         Database.Scalar("INSERT INTO tbl_VERSUsers (Username, Password, UserType, FirstName, LastName, LogonStatus) VALUES (@p0, 'Secret', 3, 'Test', 'User', @p1)", strName, blnEnabled)
         Return strName
     End Function

@@ -18,7 +18,7 @@ Public Class UserAndErrorTests
         Dim objBrowser As New Browser()
         objBrowser.LogOn()
         Assert.Contains("id=""trLocationButton""", objBrowser.Get("Contents.aspx"))
-        Dim strName As String = "menu" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim strName As String = "menu" & Database.Tag()
         Database.Scalar("INSERT INTO tbl_VERSUsers (Username, Password, UserType, FirstName, LastName, LogonStatus, CanRunReports) VALUES (@p0, 'pw', 3, 'M', 'U', 1, 0)", strName)
         objBrowser = New Browser()
         objBrowser.LogOn(strName, "pw")
@@ -32,7 +32,7 @@ Public Class UserAndErrorTests
     Public Sub UserIsInsertedUpdatedWithAndWithoutPasswordListedAndRemoved()
         Dim objBrowser As New Browser()
         objBrowser.LogOn()
-        Dim strName As String = "u" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim strName As String = "u" & Database.Tag()
         Dim colFields As New Dictionary(Of String, String) From {{"txtUsername", strName}, {"txtPassword", "first"}, {"txtFirstName", "Ann"}, {"txtLastName", "Zed" & strName}, {"lstTitle", "Ms"}, {"lstUserType", "3"}, {"cbLog", "on"}, {"txtSignature", "<b>Ann</b>"}}
         Save(objBrowser, "0", colFields)
         Assert.EndsWith("/close.htm", objBrowser.Url.AbsolutePath)
@@ -57,7 +57,7 @@ Public Class UserAndErrorTests
 
     <Fact>
     Public Sub AnOrdinaryUserCanNeitherSaveNorRemoveUsers()
-        Dim strName As String = "o" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim strName As String = "o" & Database.Tag()
         Database.Scalar("INSERT INTO tbl_VERSUsers (Username, Password, UserType, FirstName, LastName, LogonStatus) VALUES (@p0, 'pw', 3, 'O', 'U', 1)", strName)
         Dim objBrowser As New Browser()
         objBrowser.LogOn(strName, "pw")
@@ -92,7 +92,7 @@ Public Class UserAndErrorTests
         Dim objBrowser As New Browser()
         objBrowser.LogOn()
         Assert.Contains("report_list.aspx?dmode=1", objBrowser.Get("reportsmain.aspx?dmode=1"))
-        Dim strName As String = "Report " & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim strName As String = "Report " & Database.Tag()
         objBrowser.Get("ManageReport.aspx?ReportID=0")
         objBrowser.Post(New Dictionary(Of String, String) From {{"txtName", strName}, {"txtDescription", "It's new"}, {"txtReport", "SELECT 1"}, {"btnSave", "Save"}})
         Dim strHtml As String = objBrowser.Get("report_list.aspx?dmode=0")
