@@ -2,6 +2,7 @@
 <html>
 <head><title>Roster</title>
 <link rel="stylesheet" type="text/css" href="styles.css">
+<script type="text/javascript" src="scripts.js"></script>
 <script type="text/javascript">
 // A new roster starts by default the day after the location's last roster ends.
 function CmdSuggestStart() {
@@ -22,8 +23,8 @@ function CmdSuggestStart() {
   <table>
     <tr><td class="bold1">Location</td><td><select id="selLocation" runat="server" onchange="CmdSuggestStart();"></select></td></tr>
     <tr><td class="bold1">Roster name</td><td><input type="text" id="txtRosterName" runat="server" maxlength="255" size="40"></td></tr>
-    <tr><td class="bold1">Start date</td><td><input type="text" id="txtStartDate" runat="server" size="12"></td></tr>
-    <tr><td class="bold1">End date</td><td><input type="text" id="txtEndDate" runat="server" size="12"></td></tr>
+    <tr><td class="bold1">Start date</td><td><input type="text" id="txtStartDate" runat="server" size="12"><input type="button" value="..." onclick="cmdOpenCalendar('txtStartDate', 1);"></td></tr>
+    <tr><td class="bold1">End date</td><td><input type="text" id="txtEndDate" runat="server" size="12"><input type="button" value="..." onclick="cmdOpenCalendar('txtEndDate', 1);"></td></tr>
   </table>
   <asp:Label id="lblMsg" runat="server" EnableViewState="false" Style="color:#FF0000" />
   <p><input type="submit" id="btnSave" value="Save">
