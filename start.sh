@@ -58,6 +58,8 @@ events { worker_connections 256; }
 http {
   include /etc/nginx/mime.types;
   access_log off;
+  # Mono names no charset for its pages: say the UTF-8 that Web.config's globalization sends.
+  charset utf-8;
   client_max_body_size 8m;
   client_body_temp_path $RUN/body; fastcgi_temp_path $RUN/fastcgi_temp;
   proxy_temp_path $RUN/proxy; uwsgi_temp_path $RUN/uwsgi; scgi_temp_path $RUN/scgi;

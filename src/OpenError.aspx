@@ -3,7 +3,11 @@
 <head><title><%# strApplicationName %>: Application Error</title>
 <link rel="stylesheet" type="text/css" href="styles.css">
 <script type="text/javascript">
-function init() { document.getElementById('btnSend').focus(); }
+// The report frame loads only here: after Send the page runs CmdReportSent instead, and the report is gone.
+function init() {
+    document.getElementById('frmReport').src = 'ViewErrorReport.aspx?ReportID=' + document.getElementById('hdnReportID').value;
+    document.getElementById('btnSend').focus();
+}
 // Leaving the page without sending keeps the report in the store: nothing to undo.
 function CmdCancel() { }
 function CmdSend() {
@@ -26,7 +30,7 @@ function CmdReportSent() {
     <input type="button" value="Don't Send" onclick="if (document.getElementById('chkRestart').checked) top.location.href = 'main.aspx'; else history.back();">
   </div>
   <p><input type="checkbox" id="chkRestart" runat="server" checked> Restart the application</p>
-  <iframe src="ViewErrorReport.aspx?ReportID=<%# strKeyID %>" width="100%" height="300" frameborder="1"></iframe>
+  <iframe id="frmReport" width="100%" height="300" frameborder="1"></iframe>
 </form>
 </body>
 </html>

@@ -254,7 +254,7 @@ Public Class UserDetails
             ' remaining fields are loaded.
             _intUserType = DR("UserType")
             ' Joining with "" turns a null column into an empty string instead of throwing.
-            ' UserMiddleName and Page are never set here, so they keep whatever value they had.
+            ' UserMiddleName is never set here, so it keeps whatever value it had.
             _strUsername = "" & DR("Username")
             _strPassword = "" & DR("Password")
             _strTitle = "" & DR("Title")
@@ -270,6 +270,7 @@ Public Class UserDetails
             _strHome = "" & DR("HomePhone")
             _strWork = "" & DR("WorkPhone")
             _strMobile = "" & DR("MobilePhone")
+            _strPage = "" & DR("Page")
             _strEmail = "" & DR("EmailAddress")
             _strSignature = "" & DR("Signature")
             _strNotes = "" & DR("Notes")

@@ -65,6 +65,7 @@ Public Class PageTests
         Dim objBrowser As New Browser()
         objBrowser.LogOn()
         Assert.Contains("Version 1.0.0.0", objBrowser.Get("about.aspx"))
+        Assert.Equal("utf-8", objBrowser.objClient.GetAsync("about.aspx").Result.Content.Headers.ContentType.CharSet)
         Assert.Contains("location.href = \'main.aspx\';', 2000)", objBrowser.Get("splash.aspx"))
         Dim strHtml As String = objBrowser.Get("default.aspx")
         Assert.Contains("content=""4;URL=main.aspx""", strHtml)

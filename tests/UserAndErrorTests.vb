@@ -33,11 +33,13 @@ Public Class UserAndErrorTests
         Dim objBrowser As New Browser()
         objBrowser.LogOn()
         Dim strName As String = "u" & Database.Tag()
-        Dim colFields As New Dictionary(Of String, String) From {{"txtUsername", strName}, {"txtPassword", "first"}, {"txtFirstName", "Ann"}, {"txtLastName", "Zed" & strName}, {"lstTitle", "Ms"}, {"lstUserType", "3"}, {"cbLog", "on"}, {"txtSignature", "<b>Ann</b>"}}
+        Dim colFields As New Dictionary(Of String, String) From {{"txtUsername", strName}, {"txtPassword", "first"}, {"txtFirstName", "Zoë Ångström"}, {"txtLastName", "Zed" & strName}, {"txtPage", "555-0100"}, {"lstTitle", "Ms"}, {"lstUserType", "3"}, {"cbLog", "on"}, {"txtSignature", "<b>Ann</b>"}}
         Save(objBrowser, "0", colFields)
         Assert.EndsWith("/close.htm", objBrowser.Url.AbsolutePath)
         Dim intUserID As Integer = CInt(UserID(strName))
         Assert.Equal("<b>Ann</b>", CStr(Database.Scalar("SELECT Signature FROM tbl_VERSUsers WHERE UserID = @p0", intUserID)))
+        Assert.Equal("Zoë Ångström", CStr(Database.Scalar("SELECT FirstName FROM tbl_VERSUsers WHERE UserID = @p0", intUserID)))
+        Assert.Contains("value=""555-0100""", objBrowser.Get("manage_user_details.aspx?userid=" & intUserID))
 
         colFields("txtPassword") = "second"
         colFields("txtFirstName") = "Anna"
@@ -74,13 +76,15 @@ Public Class UserAndErrorTests
         objBrowser.Get("ViewErrorReport.aspx?ReportID=none")
         Assert.Equal("/OpenError.aspx", objBrowser.Url.AbsolutePath)
         Dim strErrorID As String = objBrowser.Url.Query.Split("="c)(1)
-        Assert.Contains("ViewErrorReport.aspx?ReportID=" & strErrorID, objBrowser.Html)
+        Assert.Contains("value=""" & strErrorID & """", objBrowser.Html)
         Dim strOpenError As String = objBrowser.Html
         Assert.Contains("NullReferenceException", objBrowser.Get("ViewErrorReport.aspx?ReportID=" & strErrorID))
 
         objBrowser.Html = strOpenError
         objBrowser.Url = New Uri(Browser.BaseUrl & "OpenError.aspx?ErrorID=" & strErrorID)
-        Assert.Contains("onload=""CmdReportSent();""", objBrowser.Post(New Dictionary(Of String, String) From {{"hdnSend", "1"}}))
+        Dim strSent As String = objBrowser.Post(New Dictionary(Of String, String) From {{"hdnSend", "1"}})
+        Assert.Contains("onload=""CmdReportSent();""", strSent)
+        Assert.DoesNotContain("ReportID=" & strErrorID, strSent)
         Dim strFolder As String = Path.Combine(Browser.RepositoryRoot, "stubs", "ErrorLogService", "reports")
         Assert.Contains(Directory.GetFiles(strFolder), Function(f) File.ReadAllText(f).Contains("/ViewErrorReport.aspx"))
         objBrowser.Get("ViewErrorReport.aspx?ReportID=" & strErrorID)
