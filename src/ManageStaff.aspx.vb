@@ -251,7 +251,7 @@ Public Class ManageStaff
 
         Dim strTempLocations() As String = Split(strLocationID, ",")
         Dim intCount As Integer = 0
-        Dim selLocations As New HtmlControls.HtmlSelect
+        Dim selLocations As New HtmlSelectKeepsItems
         selLocations.Attributes("style") = "width:100%"
         selLocations.Size = 5
 

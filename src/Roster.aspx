@@ -20,7 +20,7 @@ function CmdService(strService, strMethod, strFields, fnDone) {
 function CmdSubmit(strRefresh) { document.getElementById('hdnRefresh').value = strRefresh; document.forms[0].submit(); }
 // Shows the week again without filling empty shifts.
 function CmdRefresh() { CmdSubmit('1'); }
-function CmdView(intViewType) { document.getElementById('hdnViewType').value = intViewType; CmdSubmit(''); }
+function CmdView(intViewType) { document.getElementById('hdnViewType').value = intViewType; CmdSubmit('1'); }
 function CmdGetNotes(intDay) { document.getElementById('txtNotes' + intDay).focus(); }
 function SaveRosterNotes(intDay) {
     CmdService('wsStaffMember.asmx', 'AddRosterNotes', 'RosterID=' + strValue('hdnRosterID') + '&WeekNum=' + strWeekNum() +
@@ -30,6 +30,11 @@ function SaveRosterNotes(intDay) {
 function strShiftTime(intShiftID, intDayID, intPart) {
     var strTime = document.getElementById('lblShift' + intShiftID).innerHTML.split(' - ')[intPart];
     return document.getElementById('lblDate' + intDayID).innerHTML + ' ' + strTime.replace(/(\d)([AP]M)/, '$1 $2');
+}
+// Removes the person from the slot of the shown roster and week, then shows the week again.
+function CmdDeleteStaffShift(intStaffID, intShiftID, intDayID, intSlotNo) {
+    CmdService('wsStaffMember.asmx', 'DeleteStaffFromRosterShift', 'RosterID=' + strValue('hdnRosterID') + '&StaffID=' + intStaffID +
+        '&ShiftID=' + intShiftID + '&WeekNum=' + strWeekNum() + '&WeekDayID=' + intDayID, CmdRefresh);
 }
 // One person's roster adds that person; the full roster picks staff from those available.
 function CmdOpenContactList(intShiftID, intDayID, intMaxStaff) {
@@ -79,6 +84,10 @@ function CmdValidate() {
   <input type="hidden" id="hdnDir" runat="server" value="0">
   <input type="hidden" id="hdnViewType" runat="server">
   <input type="hidden" id="hdnRefresh" runat="server">
+  <script type="text/javascript">
+  // Paging, a typed week and the day filter show the week as it is; only Auto Create posts this empty, to fill empty shifts.
+  document.getElementById('hdnRefresh').value = '1';
+  </script>
   <input type="hidden" id="hdnRemainder" runat="server">
   <input type="hidden" id="hdnRStaffID" runat="server">
   <table width="100%"><tr>

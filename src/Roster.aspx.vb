@@ -553,7 +553,7 @@ Public Class Roster
                         End If
                         RoNotes = Nothing
 
-                        Dim divTextBox As New HtmlGenericControl
+                        Dim divTextBox As New HtmlGenericControl("div")
                         ' The ID and both client handlers are keyed by weekday, matching the
                         ' key the note is stored under.
                         divTextBox.ID = "txtNotes" & intWeekDay.ToString

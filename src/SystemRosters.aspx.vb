@@ -71,6 +71,8 @@ Public Class SystemRosters
         ElseIf Session("ERS_USER").UserType = 1 Or Session("ERS_USER").UserType = 2 Then
             blnAdmin = True
         End If
+        ' Hands the session's user to the check that Setup_Locations asks.
+        oSecurityCheck.RunCheck()
 
         'Check to see if this is the first time the page is being visited.
       If Page.IsPostBack = False Then
@@ -328,7 +330,7 @@ Public Class SystemRosters
 
             Dim strName As String
 
-            If IsDBNull(dr.Item("DisplayName")) = False Then
+            If IsDBNull(dr.Item("DisplayName")) = False AndAlso CType(dr.Item("DisplayName"), String) <> "" Then
 
                 strName = CType(dr.Item("DisplayName"), String)
 

@@ -44,8 +44,8 @@ Public Class RosterTests
         Return Service(objBrowser, "wsStaffMember.asmx/AddStaffToRosterShift", "RosterID", intRosterID, "StaffID", intStaffID, "ShiftID", intShiftID, "WeekNum", intWeekNum, "WeekDayID", intDay, "SlotNo", 1)
     End Function
 
-    ''' <summary>Posts the roster page as its pager and radio buttons do.</summary>
-    Private Shared Function Week(ByVal objBrowser As Browser, ByVal intDir As Integer, Optional ByVal strViewType As String = "", Optional ByVal strRefresh As String = "") As String
+    ''' <summary>Posts the roster page as its pager and radio buttons do; Auto Create posts strRefresh empty.</summary>
+    Private Shared Function Week(ByVal objBrowser As Browser, ByVal intDir As Integer, Optional ByVal strViewType As String = "", Optional ByVal strRefresh As String = "1") As String
         Return objBrowser.Post(New Dictionary(Of String, String) From {{"hdnDir", intDir.ToString()}, {"txtPageNum", Regex.Match(objBrowser.Html, "id=""txtPageNum""[^>]*value=""(\d+)""").Groups(1).Value},
             {"hdnViewType", strViewType}, {"hdnRefresh", strRefresh}})
     End Function
@@ -90,6 +90,15 @@ Public Class RosterTests
         Assert.Contains("background-color:#007962", strHtml)
         objBrowser.Post(New Dictionary(Of String, String) From {{"hdnArchive", "1"}, {"txtPageNum", "2"}})
         Assert.False(CBool(Database.Scalar("SELECT Archive FROM tbl_VERSRoster WHERE pkRosterID = @p0", intFirstID)))
+    End Sub
+
+    <Fact>
+    Public Sub LocationFilterNamesEveryLocationAndOffersArchivedOnesToAnAdministrator()
+        Dim strName As String = "R7 " & Tag()
+        Dim intLocationID As Integer = NewID("INSERT INTO tbl_VERSLocation (LocationName, DisplayName, Archive) VALUES (@p0, '', 1)", strName)
+        Dim objBrowser As New Browser()
+        objBrowser.LogOn()
+        Assert.Contains("<option value=""" & intLocationID & """>" & strName & "</option>", objBrowser.Get("SystemRosters.aspx"))
     End Sub
 
     <Fact>
@@ -149,11 +158,11 @@ Public Class RosterTests
         Dim intWeekdayShift As Integer = NewShift(intLocationID, "09:00", "17:00", 0, 2, 1, 2, 3, 4, 5)
         Dim intWeekendShift As Integer = NewShift(intLocationID, "10:00", "14:00", 0, 2, 6, 7)
         objBrowser.Get("Roster.aspx?RosterID=" & SaveRoster(objBrowser, intLocationID, "R7 " & Tag(), "03/04/2030", "03/10/2030"))
-        Dim strHtml As String = Week(objBrowser, 0, "2", "1")
+        Dim strHtml As String = Week(objBrowser, 0, "2")
         Assert.Equal({"Saturday", "Sunday"}, Regex.Matches(strHtml, "([A-Za-z]+day)<br><span id=""lblDate").Select(Function(m) m.Groups(1).Value))
         Assert.Contains("id=""lblShift" & intWeekendShift & """", strHtml)
         Assert.DoesNotContain("lblShift" & intWeekdayShift, strHtml)
-        strHtml = Week(objBrowser, 0, "1", "1")
+        strHtml = Week(objBrowser, 0, "1")
         Assert.Equal(5, Regex.Matches(strHtml, "day<br><span id=""lblDate").Count)
         Assert.DoesNotContain("Saturday", strHtml)
     End Sub
@@ -187,7 +196,7 @@ Public Class RosterTests
     End Sub
 
     <Fact>
-    Public Sub OpeningAWeekFillsShiftsUpToTheirMinimumSkippingUnavailableStaff()
+    Public Sub AutoCreateFillsShiftsUpToTheirMinimumSkippingUnavailableStaff()
         Dim objBrowser As New Browser()
         objBrowser.LogOn()
         Dim intLocationID As Integer = NewLocation(), strTag As String = Tag()
@@ -200,15 +209,16 @@ Public Class RosterTests
         Dim intRosterID As Integer = SaveRoster(objBrowser, intLocationID, "R7 " & strTag, "03/04/2030", "03/10/2030")
 
         objBrowser.Get("Roster.aspx?RosterID=" & intRosterID)
+        Week(objBrowser, 0)
         Assert.Equal(0, Slots(intRosterID, intShiftID, 1))
-        Dim strHtml As String = Week(objBrowser, 0)
+        Dim strHtml As String = Week(objBrowser, 0, "", "")
         Assert.Equal(2, Slots(intRosterID, intShiftID, 1))
         Assert.Equal(2, Slots(intRosterID, intShiftID, 2))
         Assert.Equal(0, CInt(Database.Scalar("SELECT COUNT(*) FROM tbl_VERSRosterShift WHERE fkRosterID = @p0 AND WeekDay > 2", intRosterID)))
         Assert.DoesNotContain("A" & strTag, Cell(strHtml, intShiftID, 1))
         Assert.Contains("B" & strTag, Cell(strHtml, intShiftID, 1))
         Assert.Contains("A" & strTag, Cell(strHtml, intShiftID, 2))
-        Week(objBrowser, 0)
+        Week(objBrowser, 0, "", "")
         Assert.Equal(2, Slots(intRosterID, intShiftID, 1))
     End Sub
 
@@ -244,11 +254,11 @@ Public Class RosterTests
         Service(objBrowser, "wsStaffMember.asmx/AddRosterNotes", "RosterID", intRosterID, "WeekNum", 2, "WeekdayID", 3, "RosterNotes", "Stocktake & count")
         objBrowser.Get("Roster.aspx?RosterID=" & intRosterID)
         Assert.DoesNotContain("Stocktake", objBrowser.Html)
-        Assert.Matches("id=""txtNotes3""[^>]*onblur=""SaveRosterNotes\(3\);""[^>]*>Stocktake &amp; count<", Week(objBrowser, 1, "", "1"))
+        Assert.Matches("id=""txtNotes3""[^>]*onblur=""SaveRosterNotes\(3\);""[^>]*>Stocktake &amp; count<", Week(objBrowser, 1))
         Service(objBrowser, "wsStaffMember.asmx/AddRosterNotes", "RosterID", intRosterID, "WeekNum", 2, "WeekdayID", 3, "RosterNotes", "")
         Assert.Equal(0, CInt(Database.Scalar("SELECT COUNT(*) FROM tbl_VERSNotes WHERE fkRosterID = @p0", intRosterID)))
         objBrowser.Get("Roster.aspx?RosterID=" & intRosterID)
-        Assert.Matches("id=""txtNotes3""[^>]*></span>", Week(objBrowser, 1, "", "1"))
+        Assert.Matches("<div id=""txtNotes3""[^>]*></div>", Week(objBrowser, 1))
     End Sub
 
     ''' <summary>Rules 1-3 of tbl_VERSRules: weekend shifts of part-time staff, hours a day at full

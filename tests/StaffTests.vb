@@ -121,6 +121,7 @@ Public Class StaffTests
         Assert.Contains("value=""Ann""", strHtml)
         Assert.Contains("name=""chkSystemLabel3"" checked", strHtml)
         Assert.Contains("<option selected=""selected"" value=""" & intHome & """", strHtml)
+        Assert.Matches(New Regex("id=""selListLocation""(?:(?!</select>).)*<option selected=""selected"" value=""" & intOther & """", RegexOptions.Singleline), strHtml)
         Assert.Contains("StaffAvailability.aspx?StaffID=" & intStaffID, strHtml)
         objBrowser.Post(Fields("hdnSave", 1, "txtFirstName", "Bea", "txtLastName", strName, "chkSystemLabel1", "on", "selLocation", intOther, "selListLocation", intOther))
         Assert.Equal(1, Count("SELECT COUNT(*) FROM tbl_VERSStaffMember WHERE LastName = @p0 AND FirstName = 'Bea' AND IsSupervisor = 1 AND Casual = 0", strName))
