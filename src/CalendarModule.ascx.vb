@@ -1219,7 +1219,7 @@ Public MustInherit Class CalendarModule
             chkTemp.Checked = True
         Next
 
-        tblMainCalendar.Rows.Clear()
+        tblCalendar.Rows.Clear()
         CreateCalendar()
     End Function
 
@@ -1242,7 +1242,7 @@ Public MustInherit Class CalendarModule
             chkTemp.Checked = False
         Next
 
-        tblMainCalendar.Rows.Clear()
+        tblCalendar.Rows.Clear()
         CreateCalendar()
     End Sub
 

@@ -196,7 +196,7 @@ Public Class RecordEvent
                     ' Size is compared in kilobytes after CInt rounding. With UploadSize 100, a
                     ' 102,900-byte file gives 100.49, rounds to 100 and is accepted.
                     If CInt(intFileSize / 1024) <= intAllowedFileSize Then
-                        ReDim mbyFile1(0 To intFileSize)
+                        ReDim mbyFile1(0 To intFileSize - 1)
                         strFileName = myPostedFile.FileName
                         intFileEndPos = Len(strFileName)
                         intFileStartPos = InStrRev(strFileName, "\")

@@ -119,6 +119,22 @@ Public Class EventTests
     End Sub
 
     <Fact>
+    Public Sub SelectAllAndClearAllTickTheCategoriesAndShowTheMonthAgain()
+        Dim objBrowser As New Browser()
+        objBrowser.LogOn()
+        NewCategory(objBrowser, Unique("cat"))
+        objBrowser.Get("EventCalendar.aspx")
+        Dim strHtml As String = objBrowser.Post(New Dictionary(Of String, String) From {{"ucCalendar$btnSelectAll", "Select all"}})
+        Assert.All(Regex.Matches(strHtml, "<input[^>]*chkNewsCat_[^>]*>"), Sub(m) Assert.Contains("checked", m.Value))
+        Assert.Equal(Date.Today.ToString("MMM yyyy", CultureInfo.InvariantCulture), MonthShown(strHtml))
+        Assert.Matches("id=""ucCalendar_lblNext""[^>]*>>>", strHtml)
+        Assert.Single(Regex.Matches(strHtml, ">Mon(day)?</span>"))
+        strHtml = objBrowser.Post(New Dictionary(Of String, String) From {{"ucCalendar$btnClearAll", "Clear all"}})
+        Assert.All(Regex.Matches(strHtml, "<input[^>]*chkNewsCat_[^>]*>"), Sub(m) Assert.DoesNotContain("checked", m.Value))
+        Assert.Equal(Date.Today.ToString("MMM yyyy", CultureInfo.InvariantCulture), MonthShown(strHtml))
+    End Sub
+
+    <Fact>
     Public Sub EventsListIsPagedSortedAndDeletesTheTickedRows()
         Dim objBrowser As New Browser()
         objBrowser.LogOn()
@@ -137,7 +153,8 @@ Public Class EventTests
         strHtml = objBrowser.Post(New Dictionary(Of String, String) From {{"txtPageNum", strLast}})
         Assert.Contains(strRow, strHtml)
         Dim strBox As String = Regex.Match(strHtml, Regex.Escape(strRow) & "(.|\n)*?name=""([^""]*chkDelete)""").Groups(2).Value
-        objBrowser.Post(New Dictionary(Of String, String) From {{strBox, "on"}, {"hdnDelete", "1"}, {"txtPageNum", strLast}})
+        Assert.DoesNotContain(strRow, objBrowser.Post(New Dictionary(Of String, String) From {{strBox, "on"}, {"hdnDelete", "1"}, {"txtPageNum", strLast}}))
+        Assert.EndsWith("/events.aspx", objBrowser.Url.AbsolutePath)
         Assert.Null(Database.Scalar("SELECT EventID FROM tbl_EventCalendar WHERE EventID = @p0", intEventID))
     End Sub
 
@@ -202,7 +219,8 @@ Public Class EventTests
         objServer.Wait(5000)
         Assert.Single(colMail)
         Assert.Contains("Subject: New Event Posted", colMail(0))
-        Assert.Equal("pic.gif", CStr(Database.Scalar("SELECT EventFile1 FROM tbl_EventCalendar WHERE EventTitle = @p0 AND EventPublish = 0", strTitle)))
+        Dim intEventID As Integer = CInt(Database.Scalar("SELECT EventID FROM tbl_EventCalendar WHERE EventTitle = @p0 AND EventPublish = 0 AND EventFile1 = 'pic.gif'", strTitle))
+        Assert.Equal(arrGif, Client(objBrowser).GetAsync("get_EventImage.aspx?EventID=" & intEventID).Result.Content.ReadAsByteArrayAsync().Result)
     End Sub
 
     ''' <summary>A minimal SMTP server: takes every message sent to it until the listener stops.</summary>

@@ -1,4 +1,4 @@
-<%@ Page AutoEventWireup="false" Inherits="SyraBex.EventsMain" %>
+<%@ Page AutoEventWireup="false" EnableEventValidation="false" Inherits="SyraBex.EventsMain" %>
 <html>
 <head><title>Events</title>
 <link rel="stylesheet" type="text/css" href="../../styles.css">
