@@ -127,6 +127,8 @@ Public Class ApplicationError
         Dim objEvent As New EventLog
         ' The report object carries its own service and proxy settings, so they are copied from
         ' configuration each time it is sent.
+        ' A report already sent, or lost with the store, leaves nothing to send.
+        If IsNothing(objException) OrElse IsNothing(objException(strKeyID)) Then Return objResult
         objEvent = CType(objException(strKeyID), EventLog)
         objEvent.URL = objWebServiceSettings.URL
         objEvent.Username = objWebServiceSettings.Username
@@ -211,12 +213,12 @@ Public Class ApplicationError
         objEvent.SendErrorReport(strContent)
 
         '-- Clear Report from Application collection
+        Application.Lock()
         objException.Remove(strKeyID)
 
         '-- re-assign & unlock
-        Application.Lock()
-        ' Written back under the application lock. The entry is removed only after SendErrorReport
-        ' returns, so a send that throws leaves the report in the store.
+        ' Removed and written back under the application lock. The entry is removed only after
+        ' SendErrorReport returns, so a send that throws leaves the report in the store.
         Application("System_Errors") = objException
         Application.UnLock()
 

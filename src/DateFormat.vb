@@ -95,9 +95,9 @@ Public Class DateFormat
 			End If
 		Next
 
-		' Only region 1 reads the first part as the month. Every other region reads it as the day,
-		' so the example above gives "2024-3-5 10:15 AM" for region 1 and "2024-5-3 10:15 AM"
-		' otherwise.
+		' Only region 2 reads the first part as the day, as DisplayFormat writes it. Every other
+		' region reads it as the month, so the example above gives "2024-5-3 10:15 AM" for
+		' region 2 and "2024-3-5 10:15 AM" otherwise.
 		Select Case _intRegionID		'Format as Date/Month/Year, Month/Date/Year, or Year/Month/Date by Region
 			Case 1	'USA Format = m/d/yyyy
 				strLetter = strDate(3) & "-" & strDate(1) & "-" & strDate(2)
@@ -105,8 +105,8 @@ Public Class DateFormat
 			Case 2	'UK Format = d/m/yyyy
 				strLetter = strDate(3) & "-" & strDate(2) & "-" & strDate(1)
 
-			Case Else	'Canada Format = yyyy/m/d
-				strLetter = strDate(3) & "-" & strDate(2) & "-" & strDate(1)
+			Case Else	'Canada Format = m/d/yyyy
+				strLetter = strDate(3) & "-" & strDate(1) & "-" & strDate(2)
 		End Select
 
 		strResult = Trim(strLetter & strOtherPart)

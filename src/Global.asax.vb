@@ -98,12 +98,13 @@ Public Class [Global]
 
             Dim objErrorLog As New Hashtable
             ' The existing table is reused so errors collect for the life of the application.
-            ' Nothing here removes entries.
+            ' Nothing here removes entries. The table is read and added to under the lock, so two
+            ' errors at once neither replace it nor write to it together.
+            Me.Application.Lock()
             If IsNothing(Application("System_Errors")) = False Then
                 objErrorLog = Application("System_Errors")
             End If
             objErrorLog.Add(strErrorID, objEventLog)
-            Me.Application.Lock()
             Me.Application.Item("System_Errors") = objErrorLog
             Me.Application.UnLock()
 

@@ -54,12 +54,14 @@ Public Class Report1
 
         With objReportDetails
             .ID = intReportID
-            .GetReportDetails()
+            ' An unknown ID gives no document rather than one with empty fields.
+            If Not .GetReportDetails() Then Return Nothing
 
-            ' Name and Description become element text, so ampersands are escaped before LoadXml.
-            ' The Report body sits in a CDATA section and is left as it is.
-            .Name = Replace(.Name, "&", "&amp;")
-            .Description = Replace(.Description, "&", "&amp;")
+            ' Name and Description become element text, so ampersands and angle brackets are
+            ' escaped before LoadXml. The Report body sits in a CDATA section, split wherever the
+            ' body itself holds the ]]> that would end it.
+            .Name = Replace(Replace(Replace(.Name, "&", "&amp;"), "<", "&lt;"), ">", "&gt;")
+            .Description = Replace(Replace(Replace(.Description, "&", "&amp;"), "<", "&lt;"), ">", "&gt;")
 
             Dim strReportMenu As String
 
@@ -67,7 +69,7 @@ Public Class Report1
                 "<ReportID>" & .ID.ToString & "</ReportID>" & _
                 "<ReportName>" & .Name & "</ReportName>" & _
                 "<Description>" & .Description & "</Description>" & _
-                "<Report><![CDATA[" & .Report & "]]></Report>" & _
+                "<Report><![CDATA[" & Replace(.Report, "]]>", "]]]]><![CDATA[>") & "]]></Report>" & _
                 "</ReportDetails>"
 
             ' Callers get SystemReport as the root, with one ReportDetails child holding ReportID,

@@ -194,7 +194,7 @@ Public Class ReportDetails
             strColumns = "(ReportName, DateEntered, LastUpdated, Description, Report, Security, Status)"
             ' Single quotes are doubled so each value stays inside its literal: it's becomes
             ' 'it''s'. DateEntered is written only here, on insert.
-            strRowData = "('" & Replace(strName, "'", "''") & "', '" & Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', '" & Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', '" & Replace(strDescription, "'", "''") & "', '" & Replace(strReport, "'", "''") & "', " & intSecurity.ToString & ", "
+            strRowData = "('" & Replace(strName, "'", "''") & "', '" & Now().ToString("s") & "', '" & Now().ToString("s") & "', '" & Replace(strDescription, "'", "''") & "', '" & Replace(strReport, "'", "''") & "', " & intSecurity.ToString & ", "
             ' The bit column receives the literal 1 or 0.
             If blnStatus Then
                 strRowData &= "1"
@@ -205,7 +205,7 @@ Public Class ReportDetails
             strSQL = "INSERT INTO tbl_Reports " & strColumns & " VALUES " & strRowData
         Else
             ' The update leaves DateEntered unchanged.
-            strSQL = "UPDATE tbl_Reports Set ReportName = '" & Replace(strName, "'", "''") & "', LastUpdated = '" & Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', Description = '" & Replace(strDescription, "'", "''") & "', Report = '" & Replace(strReport, "'", "''") & "', Security = " & intSecurity.ToString & ", "
+            strSQL = "UPDATE tbl_Reports Set ReportName = '" & Replace(strName, "'", "''") & "', LastUpdated = '" & Now().ToString("s") & "', Description = '" & Replace(strDescription, "'", "''") & "', Report = '" & Replace(strReport, "'", "''") & "', Security = " & intSecurity.ToString & ", "
             If blnStatus Then
                 strSQL &= "Status = 1"
             Else

@@ -245,55 +245,58 @@ Public Class UserDetails
         Dim intRecIndex As Integer
         Dim DR As SqlDataReader
         DR = SqlHelper.ExecuteReader(strConnect, CommandType.Text, strSQL)
-        intRecIndex = 0
-        ' Only the first matching row is read.
-        If DR.Read Then
-            blnExists = True
-            intRecIndex = intRecIndex + 1
-            ' UserType has no null check, so a DBNull here throws a cast error before the
-            ' remaining fields are loaded.
-            _intUserType = DR("UserType")
-            ' Joining with "" turns a null column into an empty string instead of throwing.
-            ' UserMiddleName is never set here, so it keeps whatever value it had.
-            _strUsername = "" & DR("Username")
-            _strPassword = "" & DR("Password")
-            _strTitle = "" & DR("Title")
-            _strUserFirstName = "" & DR("FirstName")
-            _strUserLastName = "" & DR("LastName")
-            _strJobTitle = "" & DR("JobTitle")
-            _strOrganization = "" & DR("Organization")
-            _strAddress = "" & DR("Address")
-            _strCity = "" & DR("City")
-            _strState = "" & DR("State")
-            _strZip = "" & DR("Zip")
-            _strCountry = "" & DR("Country")
-            _strHome = "" & DR("HomePhone")
-            _strWork = "" & DR("WorkPhone")
-            _strMobile = "" & DR("MobilePhone")
-            _strPage = "" & DR("Page")
-            _strEmail = "" & DR("EmailAddress")
-            _strSignature = "" & DR("Signature")
-            _strNotes = "" & DR("Notes")
-            ' Each flag is assigned on both paths, so a null reads as False and a reused object
-            ' never keeps an earlier True.
-            If Not IsDBNull(DR("LogonStatus")) Then
-                _blnLogonStatus = DR("LogonStatus")
-            Else
-                _blnLogonStatus = False
+        Try
+            intRecIndex = 0
+            ' Only the first matching row is read.
+            If DR.Read Then
+                blnExists = True
+                intRecIndex = intRecIndex + 1
+                ' UserType has no null check, so a DBNull here throws a cast error before the
+                ' remaining fields are loaded.
+                _intUserType = DR("UserType")
+                ' Joining with "" turns a null column into an empty string instead of throwing.
+                ' UserMiddleName is never set here, so it keeps whatever value it had.
+                _strUsername = "" & DR("Username")
+                _strPassword = "" & DR("Password")
+                _strTitle = "" & DR("Title")
+                _strUserFirstName = "" & DR("FirstName")
+                _strUserLastName = "" & DR("LastName")
+                _strJobTitle = "" & DR("JobTitle")
+                _strOrganization = "" & DR("Organization")
+                _strAddress = "" & DR("Address")
+                _strCity = "" & DR("City")
+                _strState = "" & DR("State")
+                _strZip = "" & DR("Zip")
+                _strCountry = "" & DR("Country")
+                _strHome = "" & DR("HomePhone")
+                _strWork = "" & DR("WorkPhone")
+                _strMobile = "" & DR("MobilePhone")
+                _strPage = "" & DR("Page")
+                _strEmail = "" & DR("EmailAddress")
+                _strSignature = "" & DR("Signature")
+                _strNotes = "" & DR("Notes")
+                ' Each flag is assigned on both paths, so a null reads as False and a reused object
+                ' never keeps an earlier True.
+                If Not IsDBNull(DR("LogonStatus")) Then
+                    _blnLogonStatus = DR("LogonStatus")
+                Else
+                    _blnLogonStatus = False
+                End If
+                If Not IsDBNull(DR("CanRunReports")) Then
+                    _blnCanRunReports = DR("CanRunReports")
+                Else
+                    _blnCanRunReports = False
+                End If
+                If Not IsDBNull(DR("CanRunAdminReports")) Then
+                    _blnCanRunAdminReports = DR("CanRunAdminReports")
+                Else
+                    _blnCanRunAdminReports = False
+                End If
             End If
-            If Not IsDBNull(DR("CanRunReports")) Then
-                _blnCanRunReports = DR("CanRunReports")
-            Else
-                _blnCanRunReports = False
-            End If
-            If Not IsDBNull(DR("CanRunAdminReports")) Then
-                _blnCanRunAdminReports = DR("CanRunAdminReports")
-            Else
-                _blnCanRunAdminReports = False
-            End If
-        End If
-        'Close data reader
-        DR.Close()
+        Finally
+            'Close data reader, also when reading the row throws
+            DR.Close()
+        End Try
         ' Closing the reader also releases the connection SqlHelper opened for it.
         DR = Nothing
         Return blnExists

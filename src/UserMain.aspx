@@ -14,7 +14,7 @@ function cmdEdit() {
 function cmdRemove() {
     var objList = frames['fraUsers'];
     if (objList.strSelectedID && confirm('Remove ' + objList.strSelectedName + '?'))
-        objList.location.href = 'user_list.aspx?del=1&userid=' + objList.strSelectedID;
+        objList.cmdDelete();
 }
 </script>
 </head>

@@ -56,7 +56,8 @@ Public Class ViewErrorReport
             arrHash = Application("System_Errors")
             Dim ObjReport As New EventLog
 
-            ObjReport = arrHash.Item(strReportID)
+            ' Without a report ID, or for one no longer stored, the report stays empty.
+            If Not IsNothing(arrHash) AndAlso Not IsNothing(strReportID) AndAlso arrHash.ContainsKey(strReportID) Then ObjReport = arrHash.Item(strReportID)
             strDateCreated = ObjReport.DateRecorded
             strCompanyName = ObjReport.CompanyName
             strCopyRight = ObjReport.CopyRight

@@ -52,15 +52,15 @@ Public Class Logon1
         strSQL = "SELECT UserID, Username, Password, LogonStatus From tbl_VERSUsers Where Username = @Username"
         strMessage = "Invalid credentials, please re-enter."
 
+        Dim drLogonDetails As SqlClient.SqlDataReader
         Try
-            Dim drLogonDetails As SqlClient.SqlDataReader
             drLogonDetails = SqlHelper.ExecuteReader(strConnect, CommandType.Text, strSQL, New SqlClient.SqlParameter("@Username", strUsername))
 
             If drLogonDetails.Read AndAlso Not IsDBNull(drLogonDetails("Password")) Then
                 ' User exists and has a password assigned
 
-                strDBPassword = UCase(drLogonDetails("Password"))
-                If strDBPassword = strPassword.ToUpper Then
+                strDBPassword = drLogonDetails("Password")
+                If strDBPassword = strPassword Then
                     intUserID = CInt(drLogonDetails("UserID"))
                     If drLogonDetails("LogonStatus") = True Then
                         blnLogon = True
@@ -82,6 +82,9 @@ Public Class Logon1
             lblLabel1.Text = "Error Accessing Database.<br />" & objException.Message & "<br />" & objException.Source
             lblLabel1.Text = "<BR />" & lblLabel1.Text & strSQL
             Exit Sub
+        Finally
+            ' Closed here as well, so an error after the reader opens still releases its connection.
+            If Not drLogonDetails Is Nothing Then drLogonDetails.Close()
         End Try
 
         If blnLogon Then

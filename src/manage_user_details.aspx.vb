@@ -69,7 +69,8 @@ Public Class manage_user_details
 
         If Not Me.Page.IsPostBack Then
             strID = Request.QueryString("userid")
-            If IsNumeric(strID) Then
+            ' The details, password included, are loaded for administrators only.
+            If IsNumeric(strID) AndAlso oSecurityCheck.RunCheck AndAlso oSecurityCheck.IsAdministrator Then
                 strUserTitle = ""
                 intUserType = 0
                 oUserDetails.UserID = strID

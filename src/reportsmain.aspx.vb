@@ -30,13 +30,13 @@ Public Class reportsmain
         'Put user code to initialize the page here
 
         If Page.IsPostBack = False Then
-            ' blnDMode stays 0 when dmode is missing or not numeric, so the page falls back to the
-            ' normal list with its side buttons shown.
+            ' blnDMode stays 0 when dmode is missing, not numeric or beyond an Integer, so the page
+            ' falls back to the normal list with its side buttons shown.
             Dim blnDMode As Integer
 
             btnApply.Visible = False
 
-            If IsNumeric(Request.QueryString("dmode")) = True Then
+            If IsNumeric(Request.QueryString("dmode")) = True AndAlso Math.Abs(CDbl(Request.QueryString("dmode"))) <= Integer.MaxValue Then
                 blnDMode = CInt(Request.QueryString("dmode"))
 
                 ' Only 1 switches to selection mode: side buttons hidden, the frame widened across

@@ -33,14 +33,15 @@ Public Class user_list
 
    Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
-      If Page.IsPostBack = False Then
+      If Page.IsPostBack = False Or IsNumeric(Request.Form("del")) Then
 
-         If IsNumeric(Request.QueryString("del")) Then
-            If CType(Request.QueryString("del"), Integer) = 1 Then
-               If IsNumeric(Request.QueryString("userid")) Then
+         ' A user is removed only by this page's own form post (cmdDelete), never by a link.
+         If Page.IsPostBack And IsNumeric(Request.Form("del")) Then
+            If CType(Request.Form("del"), Integer) = 1 Then
+               If IsNumeric(Request.Form("userid")) Then
                   If oSecurityCheck.RunCheck() = True Then
                      If oSecurityCheck.IsAdministrator() = True Then
-                        Delete_SystemUser(CType(Request.QueryString("userid"), Integer))
+                        Delete_SystemUser(CType(Request.Form("userid"), Integer))
                      End If
                   End If
                End If
@@ -89,9 +90,9 @@ Public Class user_list
 
          strUserName = "" & drView("LastName") & ", " & drView("FirstName")
 
-         Dim strUserParsed As String = Replace(strUserName, "'", "\'")
+         Dim strUserParsed As String = System.Web.HttpUtility.JavaScriptStringEncode(strUserName)
 
-         lblUserFullName.Text = strUserName
+         lblUserFullName.Text = Server.HtmlEncode(strUserName)
 
          objArgs.Item.Attributes("onclick") = "cmdSelect(this, '" & UserID.ToString & "', '" & strUserParsed & "');"
 

@@ -382,7 +382,8 @@ Public Class utils1
         Dim intPos As Integer
         Dim blnData As Boolean = False
 
-        intPos = InStr(UCase(strSourceString), UCase(strFieldName))
+        ' The name is matched whole, between a leading & (or the start) and its =.
+        intPos = InStr("&" & UCase(strSourceString), "&" & UCase(strFieldName) & "=")
 
         If intPos <> 0 Then
             intPos = intPos + Len(strFieldName) + 1

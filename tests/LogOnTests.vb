@@ -10,7 +10,7 @@ Public Class LogOnTests
     <Fact>
     Public Sub LogOnOpensTheSessionAndMainSendsToTheLicencePage()
         Dim objBrowser As New Browser()
-        objBrowser.LogOn("admin", "ADMIN")
+        objBrowser.LogOn("admin", "admin")
         Assert.EndsWith("/default.aspx", objBrowser.Url.AbsolutePath)
         objBrowser.Get("main.aspx")
         Assert.Equal("/License.aspx?error=1", objBrowser.Url.PathAndQuery)
@@ -30,14 +30,15 @@ Public Class LogOnTests
         Dim objBrowser As New Browser()
         Assert.Contains("Invalid credentials, please re-enter.", objBrowser.LogOn("admin", "wrong"))
         Assert.EndsWith("/logon1.aspx", objBrowser.Url.AbsolutePath)
-        Assert.Contains("Account disabled", objBrowser.LogOn(NewUser(False), "secret"))
+        Assert.Contains("Invalid credentials, please re-enter.", objBrowser.LogOn("admin", "ADMIN"))
+        Assert.Contains("Account disabled", objBrowser.LogOn(NewUser(False), "Secret"))
     End Sub
 
     <Fact>
     Public Sub AutoLogOnTakesAnEnabledAccountOnlyToMain()
         Dim strName As String = NewUser(True)
         Dim objBrowser As New Browser()
-        objBrowser.LogOn(strName, "secret")
+        objBrowser.LogOn(strName, "Secret")
         objBrowser.Get("ntautologon.aspx")
         Assert.Equal("/License.aspx?error=1", objBrowser.Url.PathAndQuery)
         Database.Scalar("UPDATE tbl_VERSUsers SET LogonStatus = 0 WHERE Username = @p0", strName)

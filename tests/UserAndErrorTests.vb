@@ -9,6 +9,12 @@ Public Class UserAndErrorTests
         Return objBrowser.Post(colFields)
     End Function
 
+    ''' <summary>Removes a user as UserMain's Remove button does: a post of the list's own form.</summary>
+    Private Shared Function Remove(ByVal objBrowser As Browser, ByVal intUserID As Integer) As String
+        objBrowser.Get("user_list.aspx")
+        Return objBrowser.Post(New Dictionary(Of String, String) From {{"del", "1"}, {"userid", intUserID.ToString}})
+    End Function
+
     Private Shared Function UserID(ByVal strUsername As String) As Object
         Return Database.Scalar("SELECT UserID FROM tbl_VERSUsers WHERE Username = @p0", strUsername)
     End Function
@@ -42,18 +48,21 @@ Public Class UserAndErrorTests
         Assert.Contains("value=""555-0100""", objBrowser.Get("manage_user_details.aspx?userid=" & intUserID))
 
         colFields("txtPassword") = "second"
-        colFields("txtFirstName") = "Anna"
+        colFields("txtFirstName") = "Anna & <Jo> O\Brien"
         Save(objBrowser, intUserID.ToString, colFields)
         Assert.Equal("first", CStr(Database.Scalar("SELECT Password FROM tbl_VERSUsers WHERE UserID = @p0", intUserID)))
-        Assert.Equal("Anna", CStr(Database.Scalar("SELECT FirstName FROM tbl_VERSUsers WHERE UserID = @p0", intUserID)))
+        Assert.Equal("Anna & <Jo> O\Brien", CStr(Database.Scalar("SELECT FirstName FROM tbl_VERSUsers WHERE UserID = @p0", intUserID)))
         colFields("pwdupdate") = "1"
         Save(objBrowser, intUserID.ToString, colFields)
         Assert.Equal("second", CStr(Database.Scalar("SELECT Password FROM tbl_VERSUsers WHERE UserID = @p0", intUserID)))
 
         Dim strHtml As String = objBrowser.Get("user_list.aspx")
-        Assert.Contains("Zed" & strName & ", Anna", strHtml)
-        Assert.Contains("cmdSelect(this, '" & intUserID & "', 'Zed" & strName & ", Anna');", Net.WebUtility.HtmlDecode(strHtml))
-        Assert.DoesNotContain("Zed" & strName, objBrowser.Get("user_list.aspx?del=1&userid=" & intUserID))
+        Assert.Contains("Zed" & strName & ", Anna &amp; &lt;Jo&gt; O\Brien", strHtml)
+        Assert.Contains("cmdSelect(this, '" & intUserID & "', 'Zed" & strName & ", Anna ", Net.WebUtility.HtmlDecode(strHtml))
+        Assert.Contains(" \u003cJo\u003e O\\Brien');", Net.WebUtility.HtmlDecode(strHtml))
+        objBrowser.Get("user_list.aspx?del=1&userid=" & intUserID)
+        Assert.NotNull(UserID(strName))
+        Assert.DoesNotContain("Zed" & strName, Remove(objBrowser, intUserID))
         Assert.Null(UserID(strName))
     End Sub
 
@@ -66,19 +75,21 @@ Public Class UserAndErrorTests
         Assert.Matches("id=""btnAdd""[^>]*disabled", objBrowser.Get("UserMain.aspx"))
         Save(objBrowser, "0", New Dictionary(Of String, String) From {{"txtUsername", strName & "x"}, {"lstUserType", "1"}})
         Assert.Null(UserID(strName & "x"))
-        objBrowser.Get("user_list.aspx?del=1&userid=1")
+        Assert.DoesNotContain("value=""admin""", objBrowser.Get("manage_user_details.aspx?userid=1"))
+        Remove(objBrowser, 1)
         Assert.NotNull(UserID("admin"))
     End Sub
 
     <Fact>
     Public Sub AnErrorEndsOnOpenErrorAndItsReportIsSentToTheErrorLog()
         Dim objBrowser As New Browser()
-        objBrowser.Get("ViewErrorReport.aspx?ReportID=none")
+        objBrowser.LogOn()
+        objBrowser.Get("nosuchpage.aspx")
         Assert.Equal("/OpenError.aspx", objBrowser.Url.AbsolutePath)
         Dim strErrorID As String = objBrowser.Url.Query.Split("="c)(1)
         Assert.Contains("value=""" & strErrorID & """", objBrowser.Html)
         Dim strOpenError As String = objBrowser.Html
-        Assert.Contains("NullReferenceException", objBrowser.Get("ViewErrorReport.aspx?ReportID=" & strErrorID))
+        Assert.Contains("/nosuchpage.aspx", objBrowser.Get("ViewErrorReport.aspx?ReportID=" & strErrorID))
 
         objBrowser.Html = strOpenError
         objBrowser.Url = New Uri(Browser.BaseUrl & "OpenError.aspx?ErrorID=" & strErrorID)
@@ -86,9 +97,11 @@ Public Class UserAndErrorTests
         Assert.Contains("onload=""CmdReportSent();""", strSent)
         Assert.DoesNotContain("ReportID=" & strErrorID, strSent)
         Dim strFolder As String = Path.Combine(Browser.RepositoryRoot, "stubs", "ErrorLogService", "reports")
-        Assert.Contains(Directory.GetFiles(strFolder), Function(f) File.ReadAllText(f).Contains("/ViewErrorReport.aspx"))
-        objBrowser.Get("ViewErrorReport.aspx?ReportID=" & strErrorID)
-        Assert.Equal("/OpenError.aspx", objBrowser.Url.AbsolutePath)
+        Assert.Contains(Directory.GetFiles(strFolder), Function(f) File.ReadAllText(f).Contains("/nosuchpage.aspx"))
+        Assert.DoesNotContain("/nosuchpage.aspx", objBrowser.Get("ViewErrorReport.aspx?ReportID=" & strErrorID))
+        Assert.Equal("/ViewErrorReport.aspx", objBrowser.Url.AbsolutePath)
+        objBrowser.Get("ViewErrorReport.aspx")
+        Assert.Equal("/ViewErrorReport.aspx", objBrowser.Url.AbsolutePath)
     End Sub
 
     <Fact>
@@ -98,13 +111,13 @@ Public Class UserAndErrorTests
         Assert.Contains("report_list.aspx?dmode=1", objBrowser.Get("reportsmain.aspx?dmode=1"))
         Dim strName As String = "Report " & Database.Tag()
         objBrowser.Get("ManageReport.aspx?ReportID=0")
-        objBrowser.Post(New Dictionary(Of String, String) From {{"txtName", strName}, {"txtDescription", "It's new"}, {"txtReport", "SELECT 1"}, {"btnSave", "Save"}})
+        objBrowser.Post(New Dictionary(Of String, String) From {{"txtName", strName}, {"txtDescription", "It's <new> & fine"}, {"txtReport", "SELECT 1"}, {"btnSave", "Save"}})
         Dim strHtml As String = objBrowser.Get("report_list.aspx?dmode=0")
         Assert.Contains(strName, strHtml)
         Dim strID As String = Regex.Match(strHtml, "cmdSelect\(this, (\d+)\);""[^>]*>\s*<td>" & strName).Groups(1).Value
         Dim strXml As String = objBrowser.Get("Report1.asmx/GetReportByID?intReportID=" & strID)
         Assert.Contains("<ReportName>" & strName & "</ReportName>", strXml)
-        Assert.Contains("<Description>It's new</Description>", strXml)
+        Assert.Contains("<Description>It's &lt;new&gt; &amp; fine</Description>", strXml)
         Assert.Contains("<![CDATA[SELECT 1]]>", strXml)
     End Sub
 
