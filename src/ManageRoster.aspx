@@ -10,7 +10,9 @@ function CmdSuggestStart() {
     var objRequest = new XMLHttpRequest();
     objRequest.open('GET', 'wsRosterValidation.asmx/GetRosterDetails?RosterID=0&LocationID=' + document.getElementById('selLocation').value, true);
     objRequest.onload = function () {
-        var objNode = objRequest.responseXML && objRequest.responseXML.getElementsByTagName('NewEndDate')[0];
+        // One row per roster of the location, the last to end last.
+        var colNodes = objRequest.responseXML ? objRequest.responseXML.getElementsByTagName('NewEndDate') : [];
+        var objNode = colNodes[colNodes.length - 1];
         document.getElementById('txtStartDate').value = objNode ? objNode.textContent : '';
     };
     objRequest.send();

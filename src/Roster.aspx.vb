@@ -167,6 +167,7 @@ Public Class Roster
             ' With a page size of 1 that is also the record count.
             intMaxPages = CInt(hdnMaxPages.Value)
             intTotalRecords = CInt(hdnMaxPages.Value)
+            If Not IsNumeric(txtPageNum.Value) Then txtPageNum.Value = 1
             intPageNum = CInt(txtPageNum.Value)
             If IsNumeric(hdnDir.Value) Then
                 intDirection = CInt(hdnDir.Value)
@@ -252,12 +253,9 @@ Public Class Roster
             ' this is also the weekday of the page's first column.
             intDayNo = Weekday(dtTempDate, Microsoft.VisualBasic.FirstDayOfWeek.Monday)
 
-            If blnIsCoordinatorShift = False Then
-                If Not IsDBNull(ds.Tables(0).Rows(intWeekcount)("IsCoordinatorShift")) Then
-                    blnIsCoordinatorShift = ds.Tables(0).Rows(intWeekcount)("IsCoordinatorShift")
-                Else
-                    blnIsCoordinatorShift = False
-                End If
+            ' Each shift's own flag, as Setup_WeekDayRosterView reads it.
+            If Not IsDBNull(ds.Tables(0).Rows(intWeekcount)("IsCoordinatorShift")) Then
+                blnIsCoordinatorShift = ds.Tables(0).Rows(intWeekcount)("IsCoordinatorShift")
             Else
                 blnIsCoordinatorShift = False
             End If
@@ -848,7 +846,7 @@ Public Class Roster
                 'Check for Management Position
                 If Not IsDBNull(ds.Tables(0).Rows(intRows)("AccessLevel")) Then
                     If ds.Tables(0).Rows(intRows)("AccessLevel") >= 4 Then
-                        lblStaff.Text = "<strong>" & strFullName & "</bold>"
+                        lblStaff.Text = "<strong>" & strFullName & "</strong>"
                     End If
                 End If
 

@@ -59,8 +59,11 @@ Public Class RosterLocation
         'This function updates or inserts a record in the AbsenceType table
         Dim params() As SqlParameter
         Dim i As Integer
+        'keep the caller's name: the check below reloads the stored one
+        Dim strNewAbsenceType As String = _strAbsenceType
 
         If Get_AbsenceInfo() Then 'record already in database, so update
+            _strAbsenceType = strNewAbsenceType
 
             ReDim params(1)
             params(0) = New SqlClient.SqlParameter("@AbsenceType", SqlDbType.NVarChar, 255, "AbsenceType")

@@ -98,7 +98,8 @@ Public Class SystemRosters
          Show_SystemRosters_ByPage(intSortBy)
 
       Else
-            If IsNumeric(hdnArchive.Value) Then
+            ' Only administrators get the archive column, so only their posts archive.
+            If IsNumeric(hdnArchive.Value) And blnAdmin Then
                 If CType(hdnArchive.Value, Integer) = 1 Then
                     ArchiveRecords()
                 End If
@@ -109,6 +110,7 @@ Public Class SystemRosters
 
             intSortBy = CType(hdnSortBy.Value, Integer)
             intMaxPages = CType(hdnMaxPages.Value, Integer)
+            If Not IsNumeric(txtPageNum.Value) Then txtPageNum.Value = 1
             intPageNum = CType(txtPageNum.Value, Integer)
 
             If IsNumeric(hdnDir.Value) Then intDirection = CType(hdnDir.Value, Integer)

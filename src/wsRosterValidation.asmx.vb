@@ -62,8 +62,8 @@ Public Class wsRosterValidation
         For i = 0 To dsStaff.Tables(0).Rows.Count - 1
             strXML += "<Table>" & _
                         "<pkStaffID>" & dsStaff.Tables(0).Rows(i)("pkStaffID") & "</pkStaffID>" & _
-                        "<FirstName>" & dsStaff.Tables(0).Rows(i)("FirstName") & "</FirstName>" & _
-                        "<LastName>" & dsStaff.Tables(0).Rows(i)("LastName") & "</LastName>" & _
+                        "<FirstName>" & System.Security.SecurityElement.Escape(dsStaff.Tables(0).Rows(i)("FirstName")) & "</FirstName>" & _
+                        "<LastName>" & System.Security.SecurityElement.Escape(dsStaff.Tables(0).Rows(i)("LastName")) & "</LastName>" & _
                         "<ErrorMessage>The following staff did not complete their required weekend shifts!</ErrorMessage></Table>"
         Next
         dsStaff = Nothing
@@ -106,8 +106,8 @@ Public Class wsRosterValidation
                         strXML += "<HoursCompleted>" & _
                                    "<Table>" & _
                                      "<pkStaffID>" & dsStaff.Tables(0).Rows(k)("pkStaffID") & "</pkStaffID>" & _
-                                     "<FirstName>" & dsStaff.Tables(0).Rows(k)("FirstName") & "</FirstName>" & _
-                                     "<LastName>" & dsStaff.Tables(0).Rows(k)("LastName") & "</LastName>" & _
+                                     "<FirstName>" & System.Security.SecurityElement.Escape(dsStaff.Tables(0).Rows(k)("FirstName")) & "</FirstName>" & _
+                                     "<LastName>" & System.Security.SecurityElement.Escape(dsStaff.Tables(0).Rows(k)("LastName")) & "</LastName>" & _
                                      "<WeekPeriod>(Week " & x & " - " & WeekdayName(i, False, FirstDayOfWeek.Monday) & ")</WeekPeriod>" & _
                                      "<ErrorMessage>The following staff did not complete their required hours!</ErrorMessage>" & _
                                    "</Table>" & _
@@ -138,8 +138,8 @@ Public Class wsRosterValidation
         For i = 0 To dsStaff.Tables(0).Rows.Count - 1
             strXML += "<Table>" & _
                         "<pkStaffID>" & dsStaff.Tables(0).Rows(i)("pkStaffID") & "</pkStaffID>" & _
-                        "<FirstName>" & dsStaff.Tables(0).Rows(i)("FirstName") & "</FirstName>" & _
-                        "<LastName>" & dsStaff.Tables(0).Rows(i)("LastName") & "</LastName>" & _
+                        "<FirstName>" & System.Security.SecurityElement.Escape(dsStaff.Tables(0).Rows(i)("FirstName")) & "</FirstName>" & _
+                        "<LastName>" & System.Security.SecurityElement.Escape(dsStaff.Tables(0).Rows(i)("LastName")) & "</LastName>" & _
                         "<WeekPeriod>" & dsStaff.Tables(0).Rows(i)("ShiftTime") & " (Week " & dsStaff.Tables(0).Rows(i)("WeekNum") & " - " & WeekdayName(CType(dsStaff.Tables(0).Rows(i)("WeekDay"), Integer), False, FirstDayOfWeek.Monday) & ")</WeekPeriod>" & _
                         "<ErrorMessage>The following shifts does not contain a level " & dsStaff.Tables(0).Rows(i)("MinAccessLevel") & " or above staff.</ErrorMessage></Table>"
         Next
@@ -167,8 +167,8 @@ Public Class wsRosterValidation
             strXML += "<PartTime>" & _
                          "<Table>" & _
                          "<pkStaffID>" & dsStaff.Tables(0).Rows(i)("pkStaffID") & "</pkStaffID>" & _
-                         "<FirstName>" & dsStaff.Tables(0).Rows(i)("FirstName") & "</FirstName>" & _
-                         "<LastName>" & dsStaff.Tables(0).Rows(i)("LastName") & "</LastName>" & _
+                         "<FirstName>" & System.Security.SecurityElement.Escape(dsStaff.Tables(0).Rows(i)("FirstName")) & "</FirstName>" & _
+                         "<LastName>" & System.Security.SecurityElement.Escape(dsStaff.Tables(0).Rows(i)("LastName")) & "</LastName>" & _
                          "<ErrorMessage>The following staff did not complete their required weekend shifts!</ErrorMessage>" & _
                          "</Table>" & _
                          "</PartTime>"
@@ -202,8 +202,8 @@ Public Class wsRosterValidation
 
                         strXML += "<HoursCompleted><Table>" & _
                                                 "<pkStaffID>" & dsStaff.Tables(0).Rows(i)("pkStaffID") & "</pkStaffID>" & _
-                                                "<FirstName>" & dsStaff.Tables(0).Rows(i)("FirstName") & "</FirstName>" & _
-                                                "<LastName>" & dsStaff.Tables(0).Rows(i)("LastName") & "</LastName>" & _
+                                                "<FirstName>" & System.Security.SecurityElement.Escape(dsStaff.Tables(0).Rows(i)("FirstName")) & "</FirstName>" & _
+                                                "<LastName>" & System.Security.SecurityElement.Escape(dsStaff.Tables(0).Rows(i)("LastName")) & "</LastName>" & _
                                                 "<WeekPeriod>(Week " & y & " - " & WeekdayName(q, False, FirstDayOfWeek.Monday) & ")</WeekPeriod>" & _
                                                 "<ErrorMessage>The following staff did not complete their required hours!</ErrorMessage>" & _
                                                 "</Table></HoursCompleted>"
@@ -224,8 +224,8 @@ Public Class wsRosterValidation
             strXML += "<AccessLevel>" & _
                         "<Table>" & _
                             "<pkStaffID>" & dsStaff.Tables(0).Rows(i)("pkStaffID") & "</pkStaffID>" & _
-                            "<FirstName>" & dsStaff.Tables(0).Rows(i)("FirstName") & "</FirstName>" & _
-                            "<LastName>" & dsStaff.Tables(0).Rows(i)("LastName") & "</LastName>" & _
+                            "<FirstName>" & System.Security.SecurityElement.Escape(dsStaff.Tables(0).Rows(i)("FirstName")) & "</FirstName>" & _
+                            "<LastName>" & System.Security.SecurityElement.Escape(dsStaff.Tables(0).Rows(i)("LastName")) & "</LastName>" & _
                             "<WeekPeriod>" & dsStaff.Tables(0).Rows(i)("ShiftTime") & " (Week " & dsStaff.Tables(0).Rows(i)("WeekNum") & " - " & WeekdayName(CType(dsStaff.Tables(0).Rows(i)("WeekDay"), Integer), False, FirstDayOfWeek.Monday) & ")</WeekPeriod>" & _
                             "<ErrorMessage>The following shifts does not contain a level " & dsStaff.Tables(0).Rows(i)("MinAccessLevel") & " or above staff.</ErrorMessage>" & _
                         "</Table>" & _
@@ -241,7 +241,7 @@ Public Class wsRosterValidation
         Dim i As Integer
         Dim ds As DataSet
         Dim dtFormat As DateFormat
-        Dim strXML As String = "<NewDataSet><NotFound /></NewDataSet>"
+        Dim strXML As String = ""
         Dim xmlData As XmlDocument = New XmlDocument
         dtFormat = New DateFormat
         dtFormat.Region = intRegion
@@ -256,18 +256,18 @@ Public Class wsRosterValidation
         End If
 
         ds = SqlHelper.ExecuteDataset(strConnect, CommandType.Text, strSQL)
-        ' The rows come in no set order; sorted by EndDate, the last one kept is the last to end.
+        ' The rows come in no set order; sorted by EndDate, the last one is the last to end.
         ds.Tables(0).DefaultView.Sort = "EndDate"
         ds.Tables.Add(ds.Tables(0).DefaultView.ToTable("Sorted"))
         ds.Tables.RemoveAt(0)
 
         For i = 0 To ds.Tables(0).Rows.Count - 1
-            strXML = "<NewDataSet><Table>" & _
+            strXML += "<Table>" & _
                      "<pkRosterID>" & ds.Tables(0).Rows(i)("pkRosterID") & "</pkRosterID>" & _
                      "<fkLocationID>" & ds.Tables(0).Rows(i)("fkLocationID") & "</fkLocationID>"
 
             If Not IsDBNull(ds.Tables(0).Rows(i)("RosterName")) Then
-                strXML += "<RosterName>" & ds.Tables(0).Rows(i)("RosterName") & "</RosterName>"
+                strXML += "<RosterName>" & System.Security.SecurityElement.Escape(ds.Tables(0).Rows(i)("RosterName")) & "</RosterName>"
             Else
                 strXML += "<RosterName/>"
             End If
@@ -275,11 +275,12 @@ Public Class wsRosterValidation
             strXML += "<StartDate>" & dtFormat.DisplayShortFormat(ds.Tables(0).Rows(i)("StartDate")) & "</StartDate>" & _
                       "<EndDate>" & dtFormat.DisplayShortFormat(ds.Tables(0).Rows(i)("EndDate")) & "</EndDate>" & _
                       "<NewEndDate>" & dtFormat.DisplayShortFormat(ds.Tables(0).Rows(i)("NewEndDate")) & "</NewEndDate>" & _
-                      "</Table></NewDataSet>"
+                      "</Table>"
 
         Next
         ds = Nothing
-        xmlData.LoadXml(strXML)
+        If strXML = "" Then strXML = "<NotFound />"
+        xmlData.LoadXml("<NewDataSet>" & strXML & "</NewDataSet>")
         Return xmlData
     End Function
 End Class

@@ -90,6 +90,23 @@ Public Class RosterTests
         Assert.Contains("background-color:#007962", strHtml)
         objBrowser.Post(New Dictionary(Of String, String) From {{"hdnArchive", "1"}, {"txtPageNum", "2"}})
         Assert.False(CBool(Database.Scalar("SELECT Archive FROM tbl_VERSRoster WHERE pkRosterID = @p0", intFirstID)))
+        Assert.Contains(strTag & "11", objBrowser.Post(New Dictionary(Of String, String) From {{"txtPageNum", "x"}}))
+    End Sub
+
+    <Fact>
+    Public Sub AnotherUsersPostBackLeavesTheArchiveFlagsAlone()
+        Dim strName As String = "R7" & Tag()
+        Database.Scalar("INSERT INTO tbl_VERSUsers (Username, Password, UserType, FirstName, LastName, LogonStatus) VALUES (@p0, 'pw', 3, 'R', 'U', 1)", strName)
+        Dim intLocationID As Integer = NewLocation()
+        Dim intRosterID As Integer = NewID("INSERT INTO tbl_VERSRoster (fkLocationID, RosterName, StartDate, EndDate) VALUES (@p0, @p1, '2030-03-04', '2030-03-10')", intLocationID, strName)
+        Dim objBrowser As New Browser()
+        objBrowser.LogOn(strName, "pw")
+        objBrowser.Get("SystemRosters.aspx")
+        Assert.Contains(strName, objBrowser.Post(New Dictionary(Of String, String) From {{"hdnLocationID", intLocationID.ToString()}, {"txtPageNum", "1"}, {"hdnMaxPages", "1"}}))
+        ' An administrator archives the roster meanwhile.
+        Database.Scalar("UPDATE tbl_VERSRoster SET Archive = 1 WHERE pkRosterID = @p0", intRosterID)
+        objBrowser.Post(New Dictionary(Of String, String) From {{"hdnArchive", "1"}})
+        Assert.True(CBool(Database.Scalar("SELECT Archive FROM tbl_VERSRoster WHERE pkRosterID = @p0", intRosterID)))
     End Sub
 
     <Fact>
@@ -109,8 +126,11 @@ Public Class RosterTests
         Assert.Contains("<NotFound", Service(objBrowser, "wsRosterValidation.asmx/GetRosterDetails", "RosterID", 0, "LocationID", intLocationID))
         Dim intRosterID As Integer = SaveRoster(objBrowser, intLocationID, strName, "03/04/2030", "03/17/2030")
         Assert.EndsWith("/SystemRosters.aspx", objBrowser.Url.AbsolutePath)
-        SaveRoster(objBrowser, intLocationID, strName & " next", "03/18/2030", "03/31/2030")
-        Assert.Contains("<NewEndDate>04/01/2030</NewEndDate>", Service(objBrowser, "wsRosterValidation.asmx/GetRosterDetails", "RosterID", 0, "LocationID", intLocationID))
+        SaveRoster(objBrowser, intLocationID, strName & " & next", "03/18/2030", "03/31/2030")
+        Dim strDetails As String = Service(objBrowser, "wsRosterValidation.asmx/GetRosterDetails", "RosterID", 0, "LocationID", intLocationID)
+        Assert.Contains("<NewEndDate>03/18/2030</NewEndDate>", strDetails)
+        Assert.Contains("<RosterName>" & strName & " &amp; next</RosterName>", strDetails)
+        Assert.Contains("<NewEndDate>04/01/2030</NewEndDate>", strDetails)
 
         Assert.Contains("value=""03/17/2030""", objBrowser.Get("ManageRoster.aspx?RosterID=" & intRosterID))
         SaveRoster(objBrowser, intLocationID, strName & " edited", "03/05/2030", "03/16/2030", intRosterID)
@@ -143,6 +163,7 @@ Public Class RosterTests
         Assert.Contains("id=""lblPageNum"">2<", strHtml)
         Assert.Contains("Thursday<br><span id=""lblDate4"" class=""style1"">03/14/2030", strHtml)
         Assert.DoesNotContain("Friday", strHtml)
+        Assert.Contains("id=""lblPageNum"">1<", objBrowser.Post(New Dictionary(Of String, String) From {{"txtPageNum", "x"}, {"hdnRefresh", "1"}}))
 
         Dim intPastID As Integer = SaveRoster(objBrowser, intLocationID, "R7 " & Tag(), "03/02/2020", "03/08/2020")
         strRow = Row(objBrowser.Get("Roster.aspx?RosterID=" & intPastID), intShiftID)
@@ -201,12 +222,15 @@ Public Class RosterTests
         objBrowser.LogOn()
         Dim intLocationID As Integer = NewLocation(), strTag As String = Tag()
         Dim intShiftID As Integer = NewShift(intLocationID, "09:00", "17:00", 2, 3, 1, 2)
+        Dim intEarly As Integer = NewShift(intLocationID, "18:00", "19:00", 1, 1, 1), intLate As Integer = NewShift(intLocationID, "20:00", "21:00", 1, 1, 1)
+        Database.Scalar("UPDATE tbl_VERSLocationShift SET IsCoordinatorShift = 1 WHERE pkShiftID IN (@p0, @p1)", intEarly, intLate)
+        Database.Scalar("UPDATE tbl_VERSStaffMember SET IsCoordinator = 1 WHERE pkStaffID = @p0", NewStaff(intLocationID, "E" & strTag))
         Dim intAway As Integer = NewStaff(intLocationID, "A" & strTag)
         For Each strName As String In {"B", "C", "D"}
             NewStaff(intLocationID, strName & strTag)
         Next
         Database.Scalar("INSERT INTO tbl_VERSStaffMemberAvailability (fkStaffID, UnavailableStart, UnavailableEnd) VALUES (@p0, '2030-03-04', '2030-03-04 23:59')", intAway)
-        Dim intRosterID As Integer = SaveRoster(objBrowser, intLocationID, "R7 " & strTag, "03/04/2030", "03/10/2030")
+        Dim intRosterID As Integer = SaveRoster(objBrowser, intLocationID, "R7 " & strTag, "03/04/2030", "03/11/2030")
 
         objBrowser.Get("Roster.aspx?RosterID=" & intRosterID)
         Week(objBrowser, 0)
@@ -218,8 +242,13 @@ Public Class RosterTests
         Assert.DoesNotContain("A" & strTag, Cell(strHtml, intShiftID, 1))
         Assert.Contains("B" & strTag, Cell(strHtml, intShiftID, 1))
         Assert.Contains("A" & strTag, Cell(strHtml, intShiftID, 2))
+        Assert.Contains("E" & strTag, Cell(strHtml, intEarly, 1))
+        Assert.Contains("E" & strTag, Cell(strHtml, intLate, 1))
         Week(objBrowser, 0, "", "")
         Assert.Equal(2, Slots(intRosterID, intShiftID, 1))
+        ' The second week holds only the roster's last day, a Monday.
+        Week(objBrowser, 1, "", "")
+        Assert.Equal(1, CInt(Database.Scalar("SELECT COUNT(DISTINCT WeekDay) FROM tbl_VERSRosterShift WHERE fkRosterID = @p0 AND WeekNum = 2", intRosterID)))
     End Sub
 
     <Fact>
