@@ -472,18 +472,19 @@ Public MustInherit Class CalendarModule
         strSQL = "Select Distinct Top 3 tbl_EventCalendar.EventID, EventTitle From tbl_EventCalendar " & _
                     "Inner Join tbl_EventPublish On tbl_EventPublish.EventID = tbl_EventCalendar.EventID " & _
                     "Where (DateDiff(d,EventStartDate,'" & datCurrent & "') >= 0 And " & _
-                    "DateDiff(d,EventEndDate,'" & datCurrent & "') <= 0) "
+                    "DateDiff(d,EventEndDate,'" & datCurrent & "') <= 0) And (tbl_EventCalendar.EventPublish = 1) "
         If Not IsNothing(Session("UserID")) Then
             If IsNumeric(Session("UserID")) Then
                 strSQL = strSQL & Get_UserDefaultSites()
             End If
         End If
         dtsEventCalendar = SqlHelper.ExecuteDataset(strConnect, CommandType.Text, strSQL)
+        'Titles are returned as HTML, their commas written as &#44; so that they do not split the list
         For intCounter = 0 To dtsEventCalendar.Tables(0).Rows.Count - 1
             If strEvents = "" Then
-                strEvents = dtsEventCalendar.Tables(0).Rows(intCounter).Item("EventID") & "," & dtsEventCalendar.Tables(0).Rows(intCounter).Item("EventTitle")
+                strEvents = dtsEventCalendar.Tables(0).Rows(intCounter).Item("EventID") & "," & Replace(Server.HtmlEncode("" & dtsEventCalendar.Tables(0).Rows(intCounter).Item("EventTitle")), ",", "&#44;")
             Else
-                strEvents = strEvents & "," & dtsEventCalendar.Tables(0).Rows(intCounter).Item("EventID") & "," & dtsEventCalendar.Tables(0).Rows(intCounter).Item("EventTitle")
+                strEvents = strEvents & "," & dtsEventCalendar.Tables(0).Rows(intCounter).Item("EventID") & "," & Replace(Server.HtmlEncode("" & dtsEventCalendar.Tables(0).Rows(intCounter).Item("EventTitle")), ",", "&#44;")
             End If
         Next
         Return strEvents
@@ -904,9 +905,9 @@ Public MustInherit Class CalendarModule
                 End If
             End If
             If Not IsDBNull(dtrInstitute("StateCode")) Then
-                strDefault = " And (tbl_EventPublish.ItemID IN (" & Determine_PublishItemID(dtrInstitute("StateCode"), blnOnce)
+                strDefault = ", " & Determine_PublishItemID(dtrInstitute("StateCode"), blnOnce) & strDefault
             End If
-            strDefault = strDefault & "))"
+            If strDefault <> "" Then strDefault = " And (tbl_EventPublish.ItemID IN (" & Mid(strDefault, 3) & "))"
         End If
         dtrInstitute.Close()
         dtrInstitute = Nothing
@@ -1070,7 +1071,7 @@ Public MustInherit Class CalendarModule
         For intCounter = 0 To Request.Form.Count - 1
             strVariableName = Request.Form.Keys(intCounter)
             If InStr(strVariableName, "hdnCSortVal") <> 0 Then
-                strCheckKey = strVariableName
+                strCheckKey = HttpUtility.JavaScriptStringEncode(strVariableName)
                 Exit For
             End If
         Next

@@ -280,6 +280,7 @@ Public Class EventsManager
         Dim rsData As SqlDataReader
         Dim strUsed As String
         selPSites.Items.Clear()
+        hdnSiteID.Value = ""
 
         strSQL = "SELECT DISTINCT dbo.tbl_PublishingList.ItemName, dbo.tbl_PublishingList.ItemID FROM dbo.tbl_PublishingGroupMembers INNER JOIN dbo.tbl_EventPublish ON dbo.tbl_PublishingGroupMembers.ItemID = dbo.tbl_EventPublish.ItemID LEFT OUTER JOIN dbo.tbl_PublishingList ON dbo.tbl_PublishingGroupMembers.ItemID = dbo.tbl_PublishingList.ItemID WHERE EventID = " & EventID & " ORDER BY dbo.tbl_PublishingList.ItemID"
         rsData = SqlHelper.ExecuteReader(strConnect, CommandType.Text, strSQL)
@@ -343,7 +344,7 @@ Public Class EventsManager
                     Dim strTrueFileName As String = Trim(rsData("EventFile1"))
                     ltrImage.Text = "<span class=""style1"">&lt;&lt;&nbsp;" & vbNewLine & _
                     "<a href=""Javascript:cmdOpenImage('" & EventID & "');"">" & _
-                    strTrueFileName & "</a>" & vbNewLine & "&nbsp;&gt;&gt;</span>&nbsp;" & vbNewLine & _
+                    Server.HtmlEncode(strTrueFileName) & "</a>" & vbNewLine & "&nbsp;&gt;&gt;</span>&nbsp;" & vbNewLine & _
                     "<input type=""button"" value=""Delete"" onClick=""Javascript:cmdDeleteImage('" & EventID & "', 0);"">"
                 End If
             End If
@@ -385,8 +386,8 @@ Public Class EventsManager
             Dim intAffected As Integer
             strSQL = "Update tbl_EventCalendar Set EventFile1 = NULL, EventInst = '' Where EventID = " & EventID
             intAffected = SqlHelper.ExecuteNonQuery(strConnect, CommandType.Text, strSQL)
-        Catch
-
+        Catch objError As Exception
+            Response.Write(objError.Message)
         End Try
     End Function
 
@@ -426,6 +427,7 @@ Public Class EventsManager
                         strImage = System.Drawing.Image.FromStream(objStream)
                         intField2 = strImage.Width
                         intField3 = strImage.Height
+                        strImage.Dispose()
 
                         strSQL = "UPDATE tbl_EventCalendar Set EventFile1 = @EventFile1, EventImage1 = @EventImage1, EventSize1 = @EventSize1, EventWidth1 = @EventWidth1, EventHeight1 = @EventHeight1 Where EventID = " & EventID
 

@@ -53,14 +53,14 @@ Public Class EventsView
         ' postback shows no close button.
         If Not Page.IsPostBack Then
 
-            dim intEventID as integer = request.querystring("EventID")
+            dim intEventID as object = request.querystring("EventID")
             ' mode=1 hides the close button.
             if request.querystring("mode")=1 then
                 btnClose.Visible = "false"
             end if
 
             If IsNumeric(intEventID) then
-                Get_Event(intEventID)
+                Get_Event(CInt(intEventID))
             End If
 
             ' The close row is added after Get_Event so it always comes below the optional URL,
@@ -93,6 +93,7 @@ Public Class EventsView
         strSQL = "SELECT * FROM tbl_EventCalendar WHERE EventID = @EventID"
         drEvent = SqlHelper.ExecuteReader(strConnect, CommandType.Text, strSQL, New SqlParameter("@EventID", EventID))
 
+        Try
         If drEvent.Read Then
 
 
@@ -239,9 +240,11 @@ Public Class EventsView
         End If
 
         ' The helper opened the connection for this reader, so closing the reader is what releases
-        ' it.
+        ' it, even when reading the row fails.
+        Finally
         drEvent.Close()
         drEvent = Nothing
+        End Try
 
     End Function
 

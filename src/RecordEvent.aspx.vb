@@ -216,11 +216,12 @@ Public Class RecordEvent
                                     imgTemp = System.Drawing.Image.FromStream(objFile)
                                     intWidth = imgTemp.Width
                                     intHeight = imgTemp.Height
+                                    imgTemp.Dispose()
                                 Catch objErr As Exception
                                     ' When decoding fails, the message is written into the page
-                                    ' and width and height keep their previous values. The bytes
-                                    ' are still stored.
+                                    ' and the name is cleared, so that the bytes are not stored.
                                     Response.Write(objErr.Message)
+                                    strFileName = ""
                                 End Try
 
                         End Select

@@ -64,7 +64,7 @@ Public Class calendar
                 If intGetHour > 12 Then
                     intGetHour = intGetHour - 12
                 End If
-                If InStr(UCase(strCurrentDate), "AM") <> 0 Then
+                If Hour(strCurrentDate) < 12 Then
                     intGetAmPm = 0
                 Else
                     intGetAmPm = 1

@@ -72,6 +72,7 @@ Public Class EventsMain
                 hdnYear.Value = Request.Form("hdnSYear")
                 hdnCategory.Value = Request.Form("hdnSCategory")
                 hdnKeywords.Value = Request.Form("hdnSKeywords")
+                strWhere = Get_SearchCriteria()
             End If
         Else
             hdnDay.Value = ""
@@ -105,6 +106,7 @@ Public Class EventsMain
         Else
             intSort = hdnSortBy.Value
             intMaxPages = hdnMaxPages.Value
+            If Not IsNumeric(txtPageNum.Value) Then txtPageNum.Value = 1
             intPageNum = txtPageNum.Value
             If IsNumeric(hdnDir.Value) Then
                 intDirection = hdnDir.Value
@@ -345,6 +347,8 @@ Public Class EventsMain
             If Session("ADMIN2") = True Then
                 intCanEdit = 1
             End If
+            'Only events the user may edit, or that have no owner, can be ticked for deletion
+            chkDelete.Enabled = (intCanEdit = 1 Or IsDBNull(objRowView("UserName")))
             objArgs.Item.Attributes("onMouseOver") = "this.style.cursor='default'"
             objArgs.Item.Attributes("onClick") = "cmdRecordClick(this, '" & objRowView("EventID") & "', '" & intCanEdit & "')"
             objArgs.Item.Attributes("ondblClick") = "cmdEditEvents('" & objRowView("EventID") & "', '" & intCanEdit & "')"
@@ -362,21 +366,21 @@ Public Class EventsMain
                     lblStatus.Text = "<img src=""../../images/false1.gif"">"
                 End If
                 strTempTitle = Trim(Mid(objRowView("EventTitle"), 1, 33))
-                If Len(strTempTitle) = 33 Then
+                If Len(strTempTitle) = 33 And InStr(strTempTitle, " ") > 0 Then
                     strTempTitle = Mid(strTempTitle, 1, InStrRev(strTempTitle, " ", -1, CompareMethod.Text))
                 End If
                 If Len(Trim(objRowView("EventTitle"))) > 33 Then
                     strTempTitle &= " ..."
                 End If
                 strTempCategory = Trim(Mid(objRowView("CategoryTitle"), 1, 18))
-                If Len(strTempCategory) = 33 Then
+                If Len(strTempCategory) = 18 And InStr(strTempCategory, " ") > 0 Then
                     strTempCategory = Mid(strTempCategory, 1, InStrRev(strTempCategory, " ", -1, CompareMethod.Text))
                 End If
                 If Len(Trim(objRowView("CategoryTitle"))) > 18 Then
                     strTempCategory &= " ... "
                 End If
-                lblTitle.Text = strTempTitle
-                lblCategory.Text = strTempCategory
+                lblTitle.Text = Server.HtmlEncode(strTempTitle)
+                lblCategory.Text = Server.HtmlEncode(strTempCategory)
 
                 If IsDBNull(objRowView("EventFile1")) = False Then
                     If objRowView("EventFile1") <> "" Then
@@ -397,7 +401,7 @@ Public Class EventsMain
         For Each objItem In dgEventCalendar.Items
             chkDelete = dgEventCalendar.Items(intCounter).FindControl("chkDelete")
             lblEventID = dgEventCalendar.Items(intCounter).FindControl("lblEventID")
-            If chkDelete.Checked = True Then
+            If chkDelete.Checked = True And chkDelete.Enabled = True Then
                 strSQL = "Delete From tbl_EventCalendar Where EventID = @EventID"
                 intRows = SqlHelper.ExecuteNonQuery(strConnect, CommandType.Text, strSQL, New SqlParameter("@EventID", lblEventID.Text))
             End If

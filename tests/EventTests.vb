@@ -78,9 +78,16 @@ Public Class EventTests
         Dim objBrowser As New Browser()
         objBrowser.LogOn()
         Dim datDay As New Date(Date.Today.Year, Date.Today.Month, 28)
-        Dim intEventID As Integer = NewEvent(objBrowser, EventFields(Unique("cal"), NewCategory(objBrowser, Unique("cat")), datDay, datDay))
+        Dim intCategoryID As Integer = NewCategory(objBrowser, Unique("cat")), strTag As String = Database.Tag()
+        Dim intEventID As Integer = NewEvent(objBrowser, EventFields(Unique("cal"), intCategoryID, datDay, datDay))
+        Dim colFields As Dictionary(Of String, String) = EventFields(Unique("hidden"), intCategoryID, datDay.AddDays(-1), datDay.AddDays(-1))
+        colFields.Remove("chkPublish")
+        Dim intHiddenID As Integer = NewEvent(objBrowser, colFields), intNamedID As Integer = NewEvent(objBrowser, EventFields(Unique("named"), intCategoryID, datDay.AddDays(-1), datDay.AddDays(-1)))
+        Database.Scalar("UPDATE tbl_EventCalendar SET EventTitle = @p0 WHERE EventID = @p1", "Smith, Jones & <Co> " & strTag, intNamedID)
         Dim strHtml As String = objBrowser.Get("EventCalendar.aspx")
         Assert.Contains("CmdViewEvent(" & intEventID & ");", strHtml)
+        Assert.Matches("CmdViewEvent\(" & intNamedID & "\);"">(<br>)?Smith&#44; Jones &amp; &lt;Co&gt; " & strTag & "<br>", strHtml)
+        Assert.DoesNotContain("CmdViewEvent(" & intHiddenID & ");", strHtml)
         Assert.Contains("CmdShowEvents(&#39;" & datDay.ToString("yyyy/M/d", CultureInfo.InvariantCulture) & "&#39;);", strHtml)
         Assert.Contains("href=""javascript:CmdRecordEvent();""", strHtml)
         Assert.Equal(datDay.ToString("MMM yyyy", CultureInfo.InvariantCulture), MonthShown(strHtml))
@@ -90,7 +97,7 @@ Public Class EventTests
         Dim intYear As Integer = CInt(MonthShown(strHtml).Substring(4))
         Assert.Equal("Jan " & (intYear + 1), MonthShown(objBrowser.Post(New Dictionary(Of String, String) From {{"hdnMonthDir", "1"}})))
         Assert.Equal("Dec " & intYear, MonthShown(objBrowser.Post(New Dictionary(Of String, String) From {{"hdnMonthDir", "-1"}})))
-        Database.Scalar("DELETE FROM tbl_EventCalendar WHERE EventID = @p0", intEventID)
+        Database.Scalar("DELETE FROM tbl_EventCalendar WHERE EventID IN (@p0, @p1, @p2)", intEventID, intHiddenID, intNamedID)
     End Sub
 
     <Fact>
@@ -107,8 +114,10 @@ Public Class EventTests
         Assert.Matches("A " & strWord & "(.|\n)*B " & strWord, strHtml)
         Assert.DoesNotContain("C " & strWord, strHtml)
         Dim strSortField As String = Regex.Match(strHtml, "CmdSortValue\('-?2', '([^']*)'\)").Groups(1).Value
-        strHtml = Search(objBrowser, strWord, intCategoryID, New Dictionary(Of String, String) From {{"ucCalendar$hdnCSort", "1"}, {strSortField, "-2"}})
+        objBrowser.Html = objBrowser.Html.Replace("""" & strSortField & """", """" & strSortField & "'""")
+        strHtml = Search(objBrowser, strWord, intCategoryID, New Dictionary(Of String, String) From {{"ucCalendar$hdnCSort", "1"}, {strSortField & "'", "-2"}})
         Assert.Matches("B " & strWord & "(.|\n)*A " & strWord, strHtml)
+        Assert.Contains("CmdSortValue('2', '" & strSortField & "\u0027')", strHtml)
     End Sub
 
     <Fact>
@@ -156,6 +165,28 @@ Public Class EventTests
         Assert.DoesNotContain(strRow, objBrowser.Post(New Dictionary(Of String, String) From {{strBox, "on"}, {"hdnDelete", "1"}, {"txtPageNum", strLast}}))
         Assert.EndsWith("/events.aspx", objBrowser.Url.AbsolutePath)
         Assert.Null(Database.Scalar("SELECT EventID FROM tbl_EventCalendar WHERE EventID = @p0", intEventID))
+
+        Dim intOtherID As Integer = NewEvent(objBrowser, EventFields(Unique("list"), intCategoryID, Date.Today, Date.Today)), strTitle As String = "Smith & <Jones> " & Database.Tag()
+        Database.Scalar("UPDATE tbl_EventCalendar SET UserName = 'someone else', EventTitle = @p0 WHERE EventID = @p1", strTitle, intOtherID)
+        strHtml = objBrowser.Get("modules/events/events.aspx")
+        Assert.Contains(">" & Net.WebUtility.HtmlEncode(strTitle) & "<", strHtml)
+        strBox = Regex.Match(strHtml, "cmdEditEvents\(&#39;" & intOtherID & "&#39;(.|\n)*?name=""([^""]*chkDelete)""").Groups(2).Value
+        objBrowser.Post(New Dictionary(Of String, String) From {{strBox, "on"}, {"hdnDelete", "1"}})
+        Assert.Equal(intOtherID, CInt(Database.Scalar("SELECT EventID FROM tbl_EventCalendar WHERE EventID = @p0", intOtherID)))
+        Database.Scalar("DELETE FROM tbl_EventCalendar WHERE EventID = @p0", intOtherID)
+    End Sub
+
+    <Fact>
+    Public Sub EventsListSearchShowsTheEventsOfTheDayCategoryAndWords()
+        Dim objBrowser As New Browser()
+        objBrowser.LogOn()
+        Dim intCategoryID As Integer = NewCategory(objBrowser, Unique("cat")), strWord As String = Unique("kw")
+        Dim intEventID As Integer = NewEvent(objBrowser, EventFields("A " & strWord, intCategoryID, New Date(2027, 8, 10), New Date(2027, 8, 10)))
+        Dim intOtherID As Integer = NewEvent(objBrowser, EventFields(Unique("other"), intCategoryID, New Date(2027, 8, 10), New Date(2027, 8, 10)))
+        objBrowser.Get("modules/events/events.aspx")
+        Dim strHtml As String = objBrowser.Post(New Dictionary(Of String, String) From {{"hdnSearchForm", "1"}, {"hdnSDay", "10"}, {"hdnSMonth", "8"}, {"hdnSYear", "2027"}, {"hdnSCategory", intCategoryID.ToString}, {"hdnSKeywords", strWord}, {"txtPageNum", "1"}})
+        Assert.Contains("cmdEditEvents(&#39;" & intEventID & "&#39;", strHtml)
+        Assert.DoesNotContain("cmdEditEvents(&#39;" & intOtherID & "&#39;", strHtml)
     End Sub
 
     <Fact>
@@ -178,6 +209,9 @@ Public Class EventTests
         colFields.Remove("chkNonWorking")
         colFields("txtEventTitle") = strTitle & "x"
         objBrowser.Post(colFields)
+        Assert.Equal(intCategoryID.ToString, Browser.Attribute(Regex.Match(objBrowser.Html, "<input[^>]*id=""hdnSiteID""[^>]*>").Value, "value"))
+        Database.Scalar("UPDATE tbl_EventCalendar SET EventFile1 = 'Smith & <Jones>.gif' WHERE EventID = @p0", intEventID)
+        Assert.Contains(">Smith &amp; &lt;Jones&gt;.gif</a>", objBrowser.Get("modules/events/EventsManager.aspx?EventID=" & intEventID))
         Assert.Equal(intEventID, CInt(Database.Scalar("SELECT EventID FROM tbl_EventCalendar WHERE EventTitle = @p0 AND EventPublish = 0 AND NonWorkingEvent = 0", strTitle & "x")))
         Assert.DoesNotContain("cmdOpenImage('", objBrowser.Get("modules/events/EventsManager.aspx?EventID=" & intEventID & "&strAction=Delete"))
         Assert.Equal(DBNull.Value, Database.Scalar("SELECT EventFile1 FROM tbl_EventCalendar WHERE EventID = @p0", intEventID))
@@ -289,6 +323,7 @@ Public Class EventTests
         Assert.Contains("var strField = 'txtSDate', intRegion = 1;", strHtml)
         Assert.Contains("var intDay = 5, intMonth = 3, intYear = 2024;", strHtml)
         Assert.Contains("var intHour = 10, intMinute = 15, intPM = 0;", strHtml)
+        Assert.Contains("var intHour = 10, intMinute = 15, intPM = 0;", objBrowser.Get("calendar.aspx?currdate=03%2f05%2f2024+10%3a15&field=txtSDate&calmode=0"))
         Assert.Contains("id=""settime""", strHtml)
         Assert.DoesNotContain("id=""settime""", objBrowser.Get("calendar.aspx?currdate=&field=txtSDate&calmode=1"))
         Assert.Contains("cmdOpenCalendar('txtEDate', 1);", objBrowser.Get("modules/events/EventsManager.aspx"))
