@@ -1117,6 +1117,8 @@ Public MustInherit Class CalendarModule
             objArgs.Item.Attributes("onMouseOver") = "this.style.cursor='hand'"
             objArgs.Item.Attributes("onClick") = "CmdRecordClick(this)"
             objArgs.Item.Attributes("ondblClick") = "CmdViewEvent('" & row("EventID") & "')"
+            objArgs.Item.Cells(0).Text = Server.HtmlEncode("" & row("EventTitle"))
+            objArgs.Item.Cells(1).Text = Server.HtmlEncode("" & row("CategoryTitle"))
             objPlaceHolder.Text = oDateFormat.DisplayShortFormat(row("EventStartDate"))
             objPlaceHolder1.Text = oDateFormat.DisplayShortFormat(row("EventEndDate"))
         End If
@@ -1153,7 +1155,7 @@ Public MustInherit Class CalendarModule
 
         If Not IsNumeric(txtPageNum.Value) Then
             txtPageNum.Value = 1
-        ElseIf CInt(txtPageNum.Value) < 0 Then
+        ElseIf CInt(txtPageNum.Value) < 1 Then
             txtPageNum.Value = 1
         Else
             If IsNumeric(lblNumPages.Text) Then
@@ -1419,7 +1421,7 @@ Public MustInherit Class CalendarModule
         tcCell.Align = "left"
         tcCell.VAlign = "top"
         tcCell.Width = "230"
-        tcCell.InnerHtml = "<b>" & strCategory1 & "</b><br>" & strCategoryDescription1
+        tcCell.InnerHtml = "<b>" & Server.HtmlEncode(strCategory1) & "</b><br>" & Server.HtmlEncode(strCategoryDescription1)
         rowCategories.Cells.Add(tcCell)
 
         'Add Spaces
@@ -1439,7 +1441,7 @@ Public MustInherit Class CalendarModule
         tcCell.Align = "left"
         tcCell.VAlign = "top"
         tcCell.Width = "230"
-        tcCell.InnerHtml = "<b>" & strCategory2 & "</b><br>" & strCategoryDescription2
+        tcCell.InnerHtml = "<b>" & Server.HtmlEncode(strCategory2) & "</b><br>" & Server.HtmlEncode(strCategoryDescription2)
         rowCategories.Cells.Add(tcCell)
 
         Return rowCategories

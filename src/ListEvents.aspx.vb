@@ -58,6 +58,7 @@ Public Class ListEvents
             ' EventID is written inside quotes into the client call that opens the event on
             ' double-click.
             objArgs.Item.Attributes("ondblClick") = "CmdViewEvent('" & objRow("EventID") & "')"
+            objArgs.Item.Cells(0).Text = Server.HtmlEncode("" & objRow("EventTitle"))
         End If
     End Sub
 

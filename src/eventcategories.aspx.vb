@@ -379,7 +379,11 @@ Partial Public Class eventcategories
         'now bind the datagrid for showing the categories
         dgCategories.DataSource = dsTemp.Tables(0).DefaultView
         dgCategories.DataBind()
-
+        'Titles and descriptions are shown as text
+        For Each objItem As DataGridItem In dgCategories.Items
+            CType(objItem.Cells(0).Controls(0), HyperLink).Text = Server.HtmlEncode(CType(objItem.Cells(0).Controls(0), HyperLink).Text)
+            objItem.Cells(1).Text = Server.HtmlEncode("" & dsTemp.Tables(0).Rows(objItem.ItemIndex)("CategoryDesc"))
+        Next
 
     End Function
 

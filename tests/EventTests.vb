@@ -308,8 +308,10 @@ Public Class EventTests
         objBrowser.LogOn()
         Dim strTitle As String = Unique("day")
         Dim intEventID As Integer = NewEvent(objBrowser, EventFields(strTitle, NewCategory(objBrowser, Unique("cat")), New Date(2027, 8, 9), New Date(2027, 8, 11)))
+        Database.Scalar("UPDATE tbl_EventCalendar SET EventTitle = @p0 WHERE EventID = @p1", strTitle & " & <Co>", intEventID)
         Dim strHtml As String = objBrowser.Get("ListEvents.aspx?TDate=2027/8/10")
         Assert.Contains("Tuesday, August 10, 2027", strHtml)
+        Assert.Contains(">" & strTitle & " &amp; &lt;Co&gt;<", strHtml)
         Assert.Contains("CmdViewEvent(&#39;" & intEventID & "&#39;)", strHtml)
         Assert.DoesNotContain(strTitle, objBrowser.Get("ListEvents.aspx?TDate=2027/8/12"))
     End Sub
