@@ -73,14 +73,17 @@ Public Class AbsenceType
 
 		Dim intRecsAffected As Integer
 		Dim prmArray() As SqlParameter
+		Dim strAbsenceType As String = _strAbsenceType
 
 		If Me.Get_AbsenceInfo Then 'Record Exists, Update it!
+			' Get_AbsenceInfo replaced the name with the stored one; the caller's new name is saved.
+			_strAbsenceType = strAbsenceType
 			ReDim prmArray(1)
 
 			prmArray(0) = New SqlParameter("@AbsenceType", SqlDbType.VarChar, 255, "AbsenceType")
 			prmArray(0).Value = _strAbsenceType
 			prmArray(1) = New SqlParameter("@LastUpdated", SqlDbType.DateTime, 8, "LastUpdated")
-			prmArray(1).Value = Format(Date.Now, "yyyy/MM/dd hh:mm:ss tt")
+			prmArray(1).Value = Date.Now
 
 			strSQL = "Update tbl_VERSAbsenceType Set AbsenceType = @AbsenceType, LastUpdated = @LastUpdated " & _
 			" Where pkAbsenceTypeID = " & _intAbsenceTypeID
@@ -90,9 +93,9 @@ Public Class AbsenceType
 			prmArray(0) = New SqlParameter("@AbsenceType", SqlDbType.VarChar, 255, "AbsenceType")
 			prmArray(0).Value = _strAbsenceType
 			prmArray(1) = New SqlParameter("@DateEntered", SqlDbType.DateTime, 8, "DateEntered")
-			prmArray(1).Value = Format(Date.Now, "yyyy/MM/dd hh:mm:ss tt")
+			prmArray(1).Value = Date.Now
 			prmArray(2) = New SqlParameter("@LastUpdated", SqlDbType.DateTime, 8, "LastUpdated")
-			prmArray(2).Value = Format(Date.Now, "yyyy/MM/dd hh:mm:ss tt")
+			prmArray(2).Value = Date.Now
 			Dim strFields As String = "(AbsenceType, DateEntered, LastUpdated)"
 			Dim strValues As String = "(@AbsenceType, @DateEntered, @LastUpdated)"
 

@@ -100,6 +100,7 @@ Public Class Location
             End If
             intSortBy = CInt(hdnSortBy.Value)
             intMaxPages = CInt(hdnMaxPages.Value)
+            If Not IsNumeric(txtPageNum.Value) Then txtPageNum.Value = 1
             intPageNum = CInt(txtPageNum.Value)
             If IsNumeric(hdnDir.Value) Then
                 intDirection = CInt(hdnDir.Value)

@@ -225,9 +225,7 @@ Public Class LocationDetails
             prmParams(9) = New SqlParameter("@Notes", SqlDbType.NText, 1073741823, "Notes")
             prmParams(9).Value = _strNotes
             prmParams(10) = New SqlParameter("@LastUpdated", SqlDbType.DateTime, 8, "LastUpdated")
-            ' hh gives a 12-hour clock, so the tt designator is what separates morning from
-            ' afternoon. For example, 14:05:09 becomes "02:05:09 PM".
-            prmParams(10).Value = Format(Now(), "yyyy/MM/dd hh:mm:ss tt")
+            prmParams(10).Value = Now()
             prmParams(11) = New SqlParameter("@MaxLeaveAllow", SqlDbType.Int, 4, "MaxLeaveAllow")
             prmParams(11).Value = _intMaxLeaveAllow
             ' DateEntered and Archive are not in this Update, so an existing row keeps its
@@ -264,9 +262,9 @@ Public Class LocationDetails
             prmParams(9) = New SqlParameter("@Notes", SqlDbType.NText, 1073741823, "Notes")
             prmParams(9).Value = _strNotes
             prmParams(10) = New SqlParameter("@DateEntered", SqlDbType.DateTime, 8, "DateEntered")
-            prmParams(10).Value = Format(Now(), "yyyy/MM/dd hh:mm:ss tt")
+            prmParams(10).Value = Now()
             prmParams(11) = New SqlParameter("@LastUpdated", SqlDbType.DateTime, 8, "LastUpdated")
-            prmParams(11).Value = Format(Now(), "yyyy/MM/dd hh:mm:ss tt")
+            prmParams(11).Value = Now()
             prmParams(12) = New SqlParameter("@MaxLeaveAllow", SqlDbType.Int, 4, "MaxLeaveAllow")
             prmParams(12).Value = _intMaxLeaveAllow
             prmParams(13) = New SqlParameter("@Archive", SqlDbType.Bit, 1, "Archive")
@@ -313,7 +311,7 @@ Public Class LocationDetails
             ' ItemCode is always written as NULL, on both update and insert.
             prmParams(1).Value = System.DBNull.Value
             prmParams(2) = New SqlParameter("@LastUpdated", SqlDbType.DateTime, 8, "LastUpdated")
-            prmParams(2).Value = Format(Now(), "yyyy/MM/dd hh:mm:ss tt")
+            prmParams(2).Value = Now()
 
             strSQL = "Update tbl_PublishingList Set ItemName = @ItemName, ItemCode = @ItemCode, LastUpdated = @LastUpdated " & _
             "Where ItemID = " & _intLocationID
@@ -330,9 +328,9 @@ Public Class LocationDetails
             prmParams(2) = New SqlParameter("@ItemCode", SqlDbType.NVarChar, 3, "ItemCode")
             prmParams(2).Value = System.DBNull.Value
             prmParams(3) = New SqlParameter("@DateEntered", SqlDbType.DateTime, 8, "DateEntered")
-            prmParams(3).Value = Format(Now(), "yyyy/MM/dd hh:mm:ss tt")
+            prmParams(3).Value = Now()
             prmParams(4) = New SqlParameter("@LastUpdated", SqlDbType.DateTime, 8, "LastUpdated")
-            prmParams(4).Value = Format(Now(), "yyyy/MM/dd hh:mm:ss tt")
+            prmParams(4).Value = Now()
             prmParams(5) = New SqlParameter("@PublishStatus", SqlDbType.Bit, 1, "PublishStatus")
             ' PublishStatus is set to True only when the row is first created. The update branch
             ' leaves it, and DateEntered, as they are.

@@ -161,11 +161,12 @@ Public Class LocationShiftDetails
         While drReaderSingle.Read()
             ' Two rows a and b build "a,b," and the trim below leaves "a,b".
             _strWeekdays = _strWeekdays & drReaderSingle("Weekday") & ","
+            intRows += 1
         End While
         drReaderSingle.Close()
         drReaderSingle = Nothing
         ' With no rows, Weekdays stays as it was and nothing is trimmed.
-        If Len(_strWeekdays) > 0 Then
+        If intRows > 0 Then
             _strWeekdays = Left(_strWeekdays, Len(_strWeekdays) - 1)
         End If
     End Function
@@ -268,9 +269,7 @@ Public Class LocationShiftDetails
             cparms(5).Value = _strShiftNotes
 
             cparms(6) = New SqlParameter("@LastUpdated", SqlDbType.DateTime, 8, "LastUpdated")
-            ' Sent as text and converted by SQL Server. "hh" with "tt" gives a 12-hour clock, so a
-            ' time of 14:05:09 is sent as "02:05:09 PM".
-            cparms(6).Value = Format(Now(), "yyyy/MM/dd hh:mm:ss tt")
+            cparms(6).Value = Now()
 
             cparms(7) = New SqlParameter("@IsCoordinatorShift", SqlDbType.Bit, 1, "IsCoordinatorShift")
             cparms(7).Value = _blnIsCoordinatorShift
@@ -302,10 +301,10 @@ Public Class LocationShiftDetails
             cparms(5).Value = _strShiftNotes
 
             cparms(6) = New SqlParameter("@DateEntered", SqlDbType.DateTime, 8, "DateEntered")
-            cparms(6).Value = Format(Now(), "yyyy/MM/dd hh:mm:ss tt")
+            cparms(6).Value = Now()
 
             cparms(7) = New SqlParameter("@LastUpdated", SqlDbType.DateTime, 8, "LastUpdated")
-            cparms(7).Value = Format(Now(), "yyyy/MM/dd hh:mm:ss tt")
+            cparms(7).Value = Now()
 
             cparms(8) = New SqlParameter("@fkLocationID", SqlDbType.Int, 4, "fkLocationID")
             cparms(8).Value = _intLocationID

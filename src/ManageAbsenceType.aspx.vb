@@ -117,7 +117,7 @@ Public Class ManageAbsenceType
             sqlparam(0).Value = txtAbsenceType.Value
         Sqlparam(1) = new SqlParameter("@LastUpdated", SqlDbType.DateTime, 8, "LastUpdated")
         ' The timestamp is taken from the web server's clock.
-        sqlparam(1).Value = Format(now(),  "yyyy/MM/dd hh:mm:ss tt")
+        sqlparam(1).Value = now()
 
         strSQL = "Update tbl_VERSAbsenceType Set AbsenceType = @AbsenceType, LastUpdated = @LastUpdated Where pkAbsenceTypeID = " & hdnAbsenceID.Value
       Else
@@ -125,9 +125,9 @@ Public Class ManageAbsenceType
         sqlparam(0) = new SqlParameter("@AbsenceType", SqlDbType.nVarChar, 255, "AbsenceType")
         sqlparam(0).Value = txtAbsenceType.Value
         Sqlparam(1) = new SqlParameter("@DateEntered", SqlDbType.DateTime, 8, "DateEntered")
-        sqlparam(1).Value = Format(now(),  "yyyy/MM/dd hh:mm:ss tt")
+        sqlparam(1).Value = now()
                 Sqlparam(2) = new SqlParameter("@LastUpdated", SqlDbType.DateTime, 8, "LastUpdated")
-        sqlparam(2).Value = Format(now(), "yyyy/MM/dd hh:mm:ss tt")
+        sqlparam(2).Value = now()
 
         Dim strFields, strValues As String
 

@@ -95,8 +95,8 @@ Public Class ManageLocation
 
 			If IsNumeric(hdnShiftID.Value) Then objLShift.ShiftID = CInt(hdnShiftID.Value)
 		objLShift.LocationID = CInt(hdnLocationID.Value)
-		objLShift.MinimumStaff = CInt(txtMinStaff.Value)
-		objLShift.MaximumStaff = CInt(txtMaxStaff.Value)
+		If IsNumeric(txtMinStaff.Value) Then objLShift.MinimumStaff = CInt(txtMinStaff.Value)
+		If IsNumeric(txtMaxStaff.Value) Then objLShift.MaximumStaff = CInt(txtMaxStaff.Value)
 
         objLShift.StartTime = objFormat.CorrectFormat(vdSETime.StartTime)
         objLShift.EndTime = objFormat.CorrectFormat(vdSETime.EndTime)

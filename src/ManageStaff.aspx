@@ -84,7 +84,7 @@ function cmdViewRoster() {
   <p class="heading4">Unavailable</p>
   <table>
     <tr><td class="bold1">Reason</td><td><select id="selReason" runat="server"></select></td>
-        <td class="bold1">Repeat</td><td><select id="selRecurrence" runat="server" EnableViewState="false"></select>
+        <td class="bold1">Repeat</td><td><select id="selRecurrence" runat="server"></select>
         <input type="text" id="txtOccurrences" runat="server" size="3" title="Occurrences"> times</td></tr>
     <tr><td class="bold1">From</td><td><input type="text" id="txtSDate" runat="server"><input type="button" value="..." onclick="cmdOpenCalendar('txtSDate');"></td>
         <td class="bold1">To</td><td><input type="text" id="txtEDate" runat="server"><input type="button" value="..." onclick="cmdOpenCalendar('txtEDate');">

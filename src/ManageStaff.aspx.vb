@@ -74,7 +74,7 @@ Public Class ManageStaff
 
             End If
         Else
-            If IsNumeric(hdnSave.Value) AndAlso CInt(hdnSave.Value) = 1 Then
+            If intReadOnly = 0 AndAlso IsNumeric(hdnSave.Value) AndAlso CInt(hdnSave.Value) = 1 Then
                 SaveStaffDetails()
                 hdnSave.Value = ""
             End If
@@ -102,7 +102,7 @@ Public Class ManageStaff
         If IsNumeric(hdnStaffID.Value) Then
             objStaff.StaffID = CInt(hdnStaffID.Value)
         End If
-        objStaff.ContactID = CInt(hdnContactID.Value)
+        If IsNumeric(hdnContactID.Value) Then objStaff.ContactID = CInt(hdnContactID.Value)
         objStaff.EmployeeID = txtEmployeeID.Value
         objStaff.FirstName = txtFirstName.Value
         objStaff.LastName = txtLastName.Value
@@ -163,6 +163,7 @@ Public Class ManageStaff
         Dim strOptions() As String = New String(3) {"Weekly", "Fortnightly", "Monthly", "Yearly"}
         Dim i As Integer = 0
 
+        selRecurrence.Items.Clear()
         Do Until i = 4
             selRecurrence.Items.Add(New ListItem(strOptions(i), strOptions(i)))
             i += 1

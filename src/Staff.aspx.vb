@@ -107,13 +107,14 @@ Public Class Staff
 
             intSort = CType(hdnSortBy.Value, Integer)     'Current SortBy
             intMaxPages = CType(hdnMaxPages.Value, Integer)   'Current Max Records
+            If Not IsNumeric(txtPageNum.Value) Then txtPageNum.Value = 1
             intPageNum = CType(txtPageNum.Value, Integer) 'Current Page Number
             If IsNumeric(hdnDir.Value) Then intDirection = CType(hdnDir.Value, Integer) 'Current Direction
             ' The new page is the current page plus the direction, so page 3 with direction 1
             ' gives 4. It is then kept within 1 and the previous request's page count.
             intPageNum = CType(txtPageNum.Value, Double) + intDirection  'Set new Page Number
-            If intPageNum < 1 Then intPageNum = 1  'Ensure > 0
             If intPageNum > intMaxPages Then intPageNum = intMaxPages   'Ensure Within Range
+            If intPageNum < 1 Then intPageNum = 1  'Ensure > 0
             Show_Staff_ByPage(intSort) 'Show new Page
         End If
 
@@ -271,8 +272,8 @@ Public Class Staff
             objArgs.Item.Attributes("onclick") = "CmdRecordClick(this);CmdEditStaff('" + titleDataTable("pkStaffID").ToString + "');"
             objArgs.Item.Attributes("title") = "Click To Edit Staff"
 
-            lblFirstName.Text = titleDataTable("FirstName").ToString
-            lblLastName.Text = titleDataTable("LastName").ToString
+            lblFirstName.Text = Server.HtmlEncode(titleDataTable("FirstName").ToString)
+            lblLastName.Text = Server.HtmlEncode(titleDataTable("LastName").ToString)
             hdnStaffID.Value = titleDataTable("pkStaffID").ToString
             ' A null flag is treated as false, which leaves the checkbox clear and the default
             ' image.

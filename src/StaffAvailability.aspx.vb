@@ -46,6 +46,9 @@ Public Class StaffAvailability
             Response.Redirect("denied.aspx?ErrorID=1001")
         ElseIf CInt(Session("ERS_USER").UserType) <> 1 And CInt(Session("ERS_USER").UserType) <> 2 Then
             Me.dgAvailability.Columns(3).Visible = False
+            ' Nor may they delete or add a period, as ManageStaff disables Add for them.
+            hdnDelete.Value = ""
+            hdnAddNew.Value = ""
         End If
 
         If Page.IsPostBack = False Then  'first time in

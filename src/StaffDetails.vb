@@ -188,8 +188,7 @@ Public Class StaffDetails
             objParams(8) = New SqlParameter("@Notes", SqlDbType.NText, 1073741823, "Notes")
             objParams(8).Value = _strNotes
             objParams(9) = New SqlParameter("@LastUpdated", SqlDbType.DateTime, 8, "LastUpdated")
-            ' tt must stay with hh. Without it, 14:05 and 02:05 would both format as 02:05.
-            objParams(9).Value = Format(Now(), "yyyy/MM/dd hh:mm:ss tt")
+            objParams(9).Value = Now()
             objParams(10) = New SqlParameter("@EmployeeID", SqlDbType.NVarChar, 50, "EmployeeID")
             objParams(10).Value = _strEmployeeID
             strSQL = "Update tbl_VERSStaffMember Set FirstName = @FirstName, LastName = @LastName, AccessLevel = @AccessLevel, IsSupervisor = @IsSupervisor, IsCoordinator = @IsCoordinator, Casual = @Casual, CashTrained = @CashTrained, FTE = @FTE, Notes = @Notes, LastUpdated = @LastUpdated, EmployeeID = @EmployeeID  Where pkStaffID = " & _intStaffID
@@ -221,9 +220,9 @@ Public Class StaffDetails
             objParams(10) = New SqlParameter("@Archive", SqlDbType.Bit, 1, "Archive")
             objParams(10).Value = False
             objParams(11) = New SqlParameter("@DateEntered", SqlDbType.DateTime, 8, "DateEntered")
-            objParams(11).Value = Format(Now(), "yyyy/MM/dd hh:mm:ss tt")
+            objParams(11).Value = Now()
             objParams(12) = New SqlParameter("@LastUpdated", SqlDbType.DateTime, 8, "LastUpdated")
-            objParams(12).Value = Format(Now(), "yyyy/MM/dd hh:mm:ss tt")
+            objParams(12).Value = Now()
             objParams(13) = New SqlParameter("@EmployeeID", SqlDbType.NVarChar, 50, "EmployeeID")
             objParams(13).Value = _strEmployeeID
             Dim strFields As String = "(fkContactID, FirstName, LastName, AccessLevel, IsSupervisor, IsCoordinator, Casual, CashTrained, FTE, Notes, Archive, DateEntered, LastUpdated, EmployeeID)"
@@ -255,8 +254,8 @@ Public Class StaffDetails
         intResult = SqlHelper.ExecuteNonQuery(strConnect, CommandType.Text, strSQL)
         Dim strFields As String = "(fkStaffID, fkLocationID, IsDefault)"
         Dim strValues As String
-        ' An empty list splits to one empty item and takes the single-item branch, where CInt("")
-        ' throws after the delete has already removed every location.
+        ' An empty list splits to one empty item and takes the single-item branch, which like
+        ' the loop skips a blank or non-numeric item.
         Dim saList() As String = Split(LocationList, ",")
         Dim i As Integer
         Dim intHome As Integer = 0
@@ -277,7 +276,7 @@ Public Class StaffDetails
                     intResult = SqlHelper.ExecuteNonQuery(strConnect, CommandType.Text, strSQL)
                 End If
             Next
-        Else
+        ElseIf IsNumeric(LocationList) Then
             If CInt(LocationList) = LocationHome Then
                 intHome = 1
             End If

@@ -76,7 +76,7 @@ Public Class wsLocationShift
                     "<MaxNoOfStaff>" & dsShift.Tables(0).Rows(0).Item("MaxNoOfStaff") & "</MaxNoOfStaff>" & _
                     "<StartTime>" & Format(dsShift.Tables(0).Rows(0).Item("StartTime"), "h:mm tt") & "</StartTime>" & _
                     "<EndTime>" & Format(dsShift.Tables(0).Rows(0).Item("EndTime"), "h:mm tt") & "</EndTime>" & _
-                    "<Notes>" & dsShift.Tables(0).Rows(0).Item("Notes") & "</Notes>" & _
+                    "<Notes>" & System.Security.SecurityElement.Escape(dsShift.Tables(0).Rows(0).Item("Notes").ToString()) & "</Notes>" & _
                     "</Table>" & _
                     "</NewDataSet>"
             End If

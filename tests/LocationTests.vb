@@ -70,6 +70,8 @@ Public Class LocationTests
         Assert.True(intLast >= 2)
         objBrowser.Post(New Dictionary(Of String, String) From {{"hdnDir", "-1"}, {"txtPageNum", intLast.ToString()}})
         Assert.Equal((intLast - 1).ToString(), Field(objBrowser, "txtPageNum"))
+        objBrowser.Post(New Dictionary(Of String, String) From {{"txtPageNum", "x"}})
+        Assert.Equal("1", Field(objBrowser, "txtPageNum"))
         Assert.Contains(intA & " " & strA, colNames)
         Assert.True(Position(colNames, strA) < Position(colNames, strB))
         colNames = Sorted(objBrowser, -1)
@@ -148,7 +150,11 @@ Public Class LocationTests
         objBrowser.Get("ManageLocation.aspx?LocationID=" & intID)
         Dim colFields As Dictionary(Of String, String) = Shift("10:05 PM", "6:00 AM", 4, 5)
         colFields("hdnShiftID") = intShiftID.ToString()
+        colFields("txtMinStaff") = ""
+        colFields("txtShiftNotes") = "Smith & Jones"
         objBrowser.Post(colFields)
+        Assert.Contains("<Notes>Smith &amp; Jones</Notes>", objBrowser.Get("locationshift.asmx/GetLocationShiftByID?ShiftID=" & intShiftID))
+        Assert.Equal(0, CInt(Database.Scalar("SELECT MinNoOfStaff FROM tbl_VERSLocationShift WHERE pkShiftID = @p0", intShiftID)))
         Assert.Equal(intShiftID, CInt(Database.Scalar("SELECT pkShiftID FROM tbl_VERSLocationShift WHERE fkLocationID = @p0", intID)))
         Assert.Equal(22, CInt(Database.Scalar("SELECT DATEPART(hour, StartTime) FROM tbl_VERSLocationShift WHERE pkShiftID = @p0", intShiftID)))
         Assert.Equal(4, CInt(Database.Scalar("SELECT MaxNoOfStaff FROM tbl_VERSLocationShift WHERE pkShiftID = @p0", intShiftID)))

@@ -104,15 +104,28 @@ Public Class StaffTests
     End Sub
 
     <Fact>
+    Public Sub StaffNamesAreShownAsTextAndAPageBoxThatIsNotANumberShowsPage1()
+        Dim strName As String = "Smith & <Jones> " & Tag()
+        Dim intStaffID As Integer = NewStaff(strName)
+        Database.Scalar("UPDATE tbl_VERSStaffMember SET AccessLevel = 1000000 + pkStaffID WHERE pkStaffID = @p0", intStaffID)
+        Dim objBrowser As Browser = Admin()
+        Assert.Contains(">" & System.Net.WebUtility.HtmlEncode(strName) & "<", objBrowser.Get("Staff.aspx?SortBy=-3"))
+        PostStaff(objBrowser, "txtPageNum", "x")
+        Assert.Matches("id=""txtPageNum""[^>]*value=""1""", objBrowser.Html)
+        Assert.Equal(intStaffID.ToString, FirstStaffID(objBrowser.Html))
+    End Sub
+
+    <Fact>
     Public Sub StaffDetailsAreSavedUnderTheNewIDLoadedAndUpdatedAndReadOnlyForAUser()
         Dim intHome As Integer = NewLocation(), intOther As Integer = NewLocation()
         Dim strName As String = "zz" & Tag()
         Dim objBrowser As Browser = Admin()
         Assert.Contains("Cash Trained", objBrowser.Get("ManageStaff.aspx"))
-        objBrowser.Post(Fields("hdnSave", 1, "txtFirstName", "Ann", "txtLastName", strName, "txtEmployeeID", "E1", "txtLevel", 3, "txtFTE", "0.5", "txtNotes", "note",
+        objBrowser.Post(Fields("hdnSave", 1, "hdnContactID", "", "txtFirstName", "Ann", "txtLastName", strName, "txtEmployeeID", "E1", "txtLevel", 3, "txtFTE", "0.5", "txtNotes", "note",
             "chkSystemLabel2", "on", "chkSystemLabel3", "on", "selLocation", intHome, "selListLocation", intHome & "," & intOther))
         Dim intStaffID As Integer = CInt(Database.Scalar("SELECT pkStaffID FROM tbl_VERSStaffMember WHERE LastName = @p0", strName))
         Assert.Matches("id=""hdnStaffID""[^>]*value=""" & intStaffID & """", objBrowser.Html)
+        Assert.Single(Regex.Matches(objBrowser.Html, ">Weekly<"))
         Assert.True(CBool(Database.Scalar("SELECT IsCoordinator FROM tbl_VERSStaffMember WHERE pkStaffID = @p0 AND Casual = 1 AND IsSupervisor = 0 AND FTE = 0.5 AND AccessLevel = 3", intStaffID)))
         Assert.Equal(2, Count("SELECT COUNT(*) FROM tbl_VERSLocationStaff WHERE fkStaffID = @p0", intStaffID))
         Assert.Equal(intHome, CInt(Database.Scalar("SELECT fkLocationID FROM tbl_VERSLocationStaff WHERE fkStaffID = @p0 AND IsDefault = 1", intStaffID)))
@@ -128,9 +141,12 @@ Public Class StaffTests
         Assert.Equal(intOther, CInt(Database.Scalar("SELECT fkLocationID FROM tbl_VERSLocationStaff WHERE fkStaffID = @p0 AND IsDefault = 1", intStaffID)))
         Assert.Equal(1, Count("SELECT COUNT(*) FROM tbl_VERSLocationStaff WHERE fkStaffID = @p0", intStaffID))
 
-        strHtml = LogOnAs(3).Get("ManageStaff.aspx?StaffID=" & intStaffID)
+        Dim objUser As Browser = LogOnAs(3)
+        strHtml = objUser.Get("ManageStaff.aspx?StaffID=" & intStaffID)
         Assert.Matches("id=""btnAdd""[^>]*disabled", strHtml)
         Assert.Contains("if (1)", strHtml)
+        objUser.Post(Fields("hdnSave", 1, "txtFirstName", "Cy", "txtLastName", strName))
+        Assert.Equal("Bea", CStr(Database.Scalar("SELECT FirstName FROM tbl_VERSStaffMember WHERE pkStaffID = @p0", intStaffID)))
     End Sub
 
     Private Shared Function AddPeriod(ByVal objBrowser As Browser, ByVal strStart As String, ByVal strEnd As String, ByVal intTypeID As Integer, ByVal strRecurrence As String, ByVal intOccurrences As Integer) As String
@@ -151,6 +167,11 @@ Public Class StaffTests
         Assert.Contains("04/08/2030 9:00:00 AM", objBrowser.Html)
         Assert.Contains("04/09/2030 5:00:00 PM", objBrowser.Html)
         Dim intID As Integer = CInt(Database.Scalar("SELECT MIN(pkAvailabilityID) FROM tbl_VERSStaffMemberAvailability WHERE fkStaffID = @p0", intStaffID))
+        Dim objUser As Browser = LogOnAs(3)
+        objUser.Get("StaffAvailability.aspx?StaffID=" & intStaffID)
+        objUser.Post(Fields("hdnDelete", 1, "hdnAvailableID", intID))
+        AddPeriod(objUser, "05/06/2030 9:00 AM", "05/06/2030 5:00 PM", intTypeID, "", 1)
+        Assert.Equal(3, Count("SELECT COUNT(*) FROM tbl_VERSStaffMemberAvailability WHERE fkStaffID = @p0", intStaffID))
         objBrowser.Post(Fields("hdnDelete", 1, "hdnAvailableID", intID))
         Assert.DoesNotContain("03/05/2030", objBrowser.Html)
         Assert.Equal(2, Count("SELECT COUNT(*) FROM tbl_VERSStaffMemberAvailability WHERE fkStaffID = @p0", intStaffID))
