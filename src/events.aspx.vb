@@ -72,7 +72,6 @@ Public Class EventsMain
                 hdnYear.Value = Request.Form("hdnSYear")
                 hdnCategory.Value = Request.Form("hdnSCategory")
                 hdnKeywords.Value = Request.Form("hdnSKeywords")
-                strWhere = Get_SearchCriteria()
             End If
         Else
             hdnDay.Value = ""
@@ -81,6 +80,7 @@ Public Class EventsMain
             hdnCategory.Value = "All"
         End If
         If hdnMonth.Value <> "" And hdnYear.Value <> "" Then
+            strWhere = Get_SearchCriteria()
         End If
 
         intPageSize = 10

@@ -148,10 +148,11 @@ Public Class EventTests
         Dim objBrowser As New Browser()
         objBrowser.LogOn()
         Dim intCategoryID As Integer = NewCategory(objBrowser, Unique("cat"))
-        Do While CInt(Database.Scalar("SELECT COUNT(*) FROM tbl_EventCalendar")) < 10
+        ' The list opens on the events of this month.
+        Do While CInt(Database.Scalar("SELECT COUNT(*) FROM tbl_EventCalendar WHERE EventStartDate <= @p0 AND EventEndDate >= @p0", Date.Today)) < 10
             NewEvent(objBrowser, EventFields(Unique("list"), intCategoryID, Date.Today, Date.Today))
         Loop
-        Dim intEventID As Integer = NewEvent(objBrowser, EventFields(Unique("list"), intCategoryID, New Date(1990, 1, 1), New Date(1990, 1, 1)))
+        Dim intEventID As Integer = NewEvent(objBrowser, EventFields(Unique("list"), intCategoryID, New Date(1990, 1, 1), Date.Today))
         Dim strRow As String = "cmdEditEvents(&#39;" & intEventID & "&#39;"
         Dim strHtml As String = objBrowser.Get("modules/events/events.aspx")
         Assert.Contains(strRow, strHtml)
@@ -187,6 +188,8 @@ Public Class EventTests
         Dim strHtml As String = objBrowser.Post(New Dictionary(Of String, String) From {{"hdnSearchForm", "1"}, {"hdnSDay", "10"}, {"hdnSMonth", "8"}, {"hdnSYear", "2027"}, {"hdnSCategory", intCategoryID.ToString}, {"hdnSKeywords", strWord}, {"txtPageNum", "1"}})
         Assert.Contains("cmdEditEvents(&#39;" & intEventID & "&#39;", strHtml)
         Assert.DoesNotContain("cmdEditEvents(&#39;" & intOtherID & "&#39;", strHtml)
+        ' Paging keeps the search.
+        Assert.DoesNotContain("cmdEditEvents(&#39;" & intOtherID & "&#39;", objBrowser.Post(New Dictionary(Of String, String) From {{"txtPageNum", "1"}}))
     End Sub
 
     <Fact>
