@@ -396,7 +396,7 @@ BEGIN
 END
 GO
 
--- Staff (issue 6): the staff list, unavailability, the staff services and the seeded rules.
+-- Staff: the staff list, unavailability, the staff services and the seeded rules.
 
 -- Staff.aspx.vb: one page of staff sorted by column @SortBy (1 FirstName .. 6 Casual) in @SortOrder
 -- (1 / -1); @ReqCriteria is the page's WHERE text; the count of all matches in @TotalRecords
@@ -506,7 +506,7 @@ INSERT INTO dbo.tbl_VERSRules (pkRuleID, RuleName, RuleValue) VALUES (3, 'Minimu
 SET IDENTITY_INSERT dbo.tbl_VERSRules OFF
 GO
 
--- Rosters (issue 7): the roster list, the weekly roster's shifts, roster slots and the roster checks.
+-- Rosters: the roster list, the weekly roster's shifts, roster slots and the roster checks.
 
 -- SystemRosters.aspx.vb: one page of rosters with their location, sorted by column @SortBy (1-5) in
 -- @SortOrder (1 / -1); @ReqCriteria is the page's WHERE text; the count of all matches in @TotalRecords

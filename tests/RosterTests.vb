@@ -5,7 +5,7 @@ Imports System.Text.RegularExpressions
 Public Class RosterTests
 
     Private Shared Function NewLocation() As Integer
-        Return NewID("INSERT INTO tbl_VERSLocation (LocationName) VALUES (@p0)", "R7 " & Tag())
+        Return NewID("INSERT INTO tbl_VERSLocation (LocationName) VALUES (@p0)", "Roster " & Tag())
     End Function
 
     ''' <summary>A current shift on 1900-01-01 times ("09:00"), days 1 = Monday .. 7 = Sunday.</summary>
@@ -19,7 +19,7 @@ Public Class RosterTests
     End Function
 
     Private Shared Function NewStaff(ByVal intLocationID As Integer, ByVal strLastName As String, Optional ByVal intAccessLevel As Integer = 0, Optional ByVal dblFTE As Double = 1) As Integer
-        Dim intStaffID As Integer = NewID("INSERT INTO tbl_VERSStaffMember (FirstName, LastName, AccessLevel, FTE) VALUES ('R7', @p0, @p1, @p2)", strLastName, intAccessLevel, dblFTE)
+        Dim intStaffID As Integer = NewID("INSERT INTO tbl_VERSStaffMember (FirstName, LastName, AccessLevel, FTE) VALUES ('Roster', @p0, @p1, @p2)", strLastName, intAccessLevel, dblFTE)
         Database.Scalar("INSERT INTO tbl_VERSLocationStaff (fkStaffID, fkLocationID, IsDefault) VALUES (@p0, @p1, 1)", intStaffID, intLocationID)
         Return intStaffID
     End Function
@@ -95,7 +95,7 @@ Public Class RosterTests
 
     <Fact>
     Public Sub AnotherUsersPostBackLeavesTheArchiveFlagsAlone()
-        Dim strName As String = "R7" & Tag()
+        Dim strName As String = "Roster" & Tag()
         Database.Scalar("INSERT INTO tbl_VERSUsers (Username, Password, UserType, FirstName, LastName, LogonStatus) VALUES (@p0, 'pw', 3, 'R', 'U', 1)", strName)
         Dim intLocationID As Integer = NewLocation()
         Dim intRosterID As Integer = NewID("INSERT INTO tbl_VERSRoster (fkLocationID, RosterName, StartDate, EndDate) VALUES (@p0, @p1, '2030-03-04', '2030-03-10')", intLocationID, strName)
@@ -111,7 +111,7 @@ Public Class RosterTests
 
     <Fact>
     Public Sub LocationFilterNamesEveryLocationAndOffersArchivedOnesToAnAdministrator()
-        Dim strName As String = "R7 " & Tag()
+        Dim strName As String = "Roster " & Tag()
         Dim intLocationID As Integer = NewID("INSERT INTO tbl_VERSLocation (LocationName, DisplayName, Archive) VALUES (@p0, '', 1)", strName)
         Dim objBrowser As New Browser()
         objBrowser.LogOn()
@@ -122,7 +122,7 @@ Public Class RosterTests
     Public Sub RosterIsCreatedFromTheSuggestedStartAndEdited()
         Dim objBrowser As New Browser()
         objBrowser.LogOn()
-        Dim intLocationID As Integer = NewLocation(), strName As String = "R7 " & Tag()
+        Dim intLocationID As Integer = NewLocation(), strName As String = "Roster " & Tag()
         Assert.Contains("<NotFound", Service(objBrowser, "wsRosterValidation.asmx/GetRosterDetails", "RosterID", 0, "LocationID", intLocationID))
         Dim intRosterID As Integer = SaveRoster(objBrowser, intLocationID, strName, "03/04/2030", "03/17/2030")
         Assert.EndsWith("/SystemRosters.aspx", objBrowser.Url.AbsolutePath)
@@ -145,9 +145,9 @@ Public Class RosterTests
         objBrowser.LogOn()
         Dim intLocationID As Integer = NewLocation()
         Dim intShiftID As Integer = NewShift(intLocationID, "09:00", "17:00", 0, 2, 1, 2, 3, 4, 5)
-        Dim intEventID As Integer = NewID("INSERT INTO tbl_EventCalendar (EventTitle, EventStartDate, EventEndDate, EventPublish, NonWorkingEvent) VALUES ('R7 Holiday', '2030-03-06', '2030-03-06 23:59', 1, 1)")
+        Dim intEventID As Integer = NewID("INSERT INTO tbl_EventCalendar (EventTitle, EventStartDate, EventEndDate, EventPublish, NonWorkingEvent) VALUES ('Roster Holiday', '2030-03-06', '2030-03-06 23:59', 1, 1)")
         Database.Scalar("INSERT INTO tbl_EventPublish (EventID, ItemID) VALUES (@p0, @p1)", intEventID, intLocationID)
-        Dim intRosterID As Integer = SaveRoster(objBrowser, intLocationID, "R7 " & Tag(), "03/04/2030", "03/14/2030")
+        Dim intRosterID As Integer = SaveRoster(objBrowser, intLocationID, "Roster " & Tag(), "03/04/2030", "03/14/2030")
 
         Dim strHtml As String = objBrowser.Get("Roster.aspx?RosterID=" & intRosterID)
         Assert.Contains("id=""lblNumPages"">2<", strHtml)
@@ -155,7 +155,7 @@ Public Class RosterTests
         Assert.Contains("Sunday<br><span id=""lblDate7"" class=""style1"">03/10/2030", strHtml)
         Dim strRow As String = Row(strHtml, intShiftID)
         Assert.Equal(2, Regex.Matches(strRow, "bgcolor=""#CCCCCC""").Count)
-        Assert.Matches("bgcolor=""#DDDDDD""><span class=""heading4""[^>]*>R7 Holiday", strRow)
+        Assert.Matches("bgcolor=""#DDDDDD""><span class=""heading4""[^>]*>Roster Holiday", strRow)
         Assert.Contains("CmdOpenContactList(" & intShiftID & ", 1, 2)", strRow)
         Database.Scalar("DELETE FROM tbl_EventCalendar WHERE EventID = @p0", intEventID)
 
@@ -165,7 +165,7 @@ Public Class RosterTests
         Assert.DoesNotContain("Friday", strHtml)
         Assert.Contains("id=""lblPageNum"">1<", objBrowser.Post(New Dictionary(Of String, String) From {{"txtPageNum", "x"}, {"hdnRefresh", "1"}}))
 
-        Dim intPastID As Integer = SaveRoster(objBrowser, intLocationID, "R7 " & Tag(), "03/02/2020", "03/08/2020")
+        Dim intPastID As Integer = SaveRoster(objBrowser, intLocationID, "Roster " & Tag(), "03/02/2020", "03/08/2020")
         strRow = Row(objBrowser.Get("Roster.aspx?RosterID=" & intPastID), intShiftID)
         Assert.Equal(5, Regex.Matches(strRow, "bgcolor=""#EEEEEE"".*?images/lock1.gif", RegexOptions.Singleline).Count)
         Assert.DoesNotContain("CmdOpenContactList", strRow)
@@ -178,7 +178,7 @@ Public Class RosterTests
         Dim intLocationID As Integer = NewLocation()
         Dim intWeekdayShift As Integer = NewShift(intLocationID, "09:00", "17:00", 0, 2, 1, 2, 3, 4, 5)
         Dim intWeekendShift As Integer = NewShift(intLocationID, "10:00", "14:00", 0, 2, 6, 7)
-        objBrowser.Get("Roster.aspx?RosterID=" & SaveRoster(objBrowser, intLocationID, "R7 " & Tag(), "03/04/2030", "03/10/2030"))
+        objBrowser.Get("Roster.aspx?RosterID=" & SaveRoster(objBrowser, intLocationID, "Roster " & Tag(), "03/04/2030", "03/10/2030"))
         Dim strHtml As String = Week(objBrowser, 0, "2")
         Assert.Equal({"Saturday", "Sunday"}, Regex.Matches(strHtml, "([A-Za-z]+day)<br><span id=""lblDate").Select(Function(m) m.Groups(1).Value))
         Assert.Contains("id=""lblShift" & intWeekendShift & """", strHtml)
@@ -195,7 +195,7 @@ Public Class RosterTests
         Dim intLocationID As Integer = NewLocation(), strTag As String = Tag()
         Dim intShiftID As Integer = NewShift(intLocationID, "09:00", "17:00", 0, 2, 1)
         Dim intAnn As Integer = NewStaff(intLocationID, "Ann" & strTag), intBob As Integer = NewStaff(intLocationID, "Bob" & strTag), intCy As Integer = NewStaff(intLocationID, "Cy" & strTag)
-        Dim intRosterID As Integer = SaveRoster(objBrowser, intLocationID, "R7 " & strTag, "03/04/2030", "03/10/2030")
+        Dim intRosterID As Integer = SaveRoster(objBrowser, intLocationID, "Roster " & strTag, "03/04/2030", "03/10/2030")
 
         Assert.Contains("CmdOpenContactList(" & intShiftID & ", 1, 2)", objBrowser.Get("Roster.aspx?RosterID=" & intRosterID))
         Assert.Contains(">true<", AddStaff(objBrowser, intRosterID, intAnn, intShiftID, 1, 1))
@@ -230,7 +230,7 @@ Public Class RosterTests
             NewStaff(intLocationID, strName & strTag)
         Next
         Database.Scalar("INSERT INTO tbl_VERSStaffMemberAvailability (fkStaffID, UnavailableStart, UnavailableEnd) VALUES (@p0, '2030-03-04', '2030-03-04 23:59')", intAway)
-        Dim intRosterID As Integer = SaveRoster(objBrowser, intLocationID, "R7 " & strTag, "03/04/2030", "03/11/2030")
+        Dim intRosterID As Integer = SaveRoster(objBrowser, intLocationID, "Roster " & strTag, "03/04/2030", "03/11/2030")
 
         objBrowser.Get("Roster.aspx?RosterID=" & intRosterID)
         Week(objBrowser, 0)
@@ -259,7 +259,7 @@ Public Class RosterTests
         Dim intShiftID As Integer = NewShift(intLocationID, "09:00", "17:00", 0, 1, 1, 2, 3, 4)
         Dim intMe As Integer = NewStaff(intLocationID, "Me" & strTag), intOther As Integer = NewStaff(intLocationID, "Other" & strTag)
         Database.Scalar("INSERT INTO tbl_VERSStaffMemberAvailability (fkStaffID, UnavailableStart, UnavailableEnd) VALUES (@p0, '2030-03-06', '2030-03-06 23:59')", intMe)
-        Dim intRosterID As Integer = SaveRoster(objBrowser, intLocationID, "R7 " & strTag, "03/04/2030", "03/10/2030")
+        Dim intRosterID As Integer = SaveRoster(objBrowser, intLocationID, "Roster " & strTag, "03/04/2030", "03/10/2030")
         Assert.Contains("<pkRosterID>" & intRosterID & "</pkRosterID>", Service(objBrowser, "rosterfunctions.asmx/GetLocationRoster", "LocationID", intLocationID))
         AddStaff(objBrowser, intRosterID, intOther, intShiftID, 1, 1)
         AddStaff(objBrowser, intRosterID, intMe, intShiftID, 1, 2)
@@ -279,7 +279,7 @@ Public Class RosterTests
     Public Sub DayNoteIsSavedShownAgainAndDeletedWhenEmptied()
         Dim objBrowser As New Browser()
         objBrowser.LogOn()
-        Dim intRosterID As Integer = SaveRoster(objBrowser, NewLocation(), "R7 " & Tag(), "03/04/2030", "03/17/2030")
+        Dim intRosterID As Integer = SaveRoster(objBrowser, NewLocation(), "Roster " & Tag(), "03/04/2030", "03/17/2030")
         Service(objBrowser, "wsStaffMember.asmx/AddRosterNotes", "RosterID", intRosterID, "WeekNum", 2, "WeekdayID", 3, "RosterNotes", "Stocktake & count")
         objBrowser.Get("Roster.aspx?RosterID=" & intRosterID)
         Assert.DoesNotContain("Stocktake", objBrowser.Html)
@@ -299,7 +299,7 @@ Public Class RosterTests
         Dim intLocationID As Integer = NewLocation(), strTag As String = Tag()
         Dim intAllDay As Integer = NewShift(intLocationID, "00:00", "00:00", 0, 9, 1, 2, 3, 4, 5, 6, 7)
         Dim intHour As Integer = NewShift(intLocationID, "09:00", "10:00", 0, 9, 1, 2, 3, 4, 5, 6, 7)
-        Dim intRosterID As Integer = SaveRoster(objBrowser, intLocationID, "R7 " & strTag, "03/04/2030", "03/17/2030")
+        Dim intRosterID As Integer = SaveRoster(objBrowser, intLocationID, "Roster " & strTag, "03/04/2030", "03/17/2030")
         Dim intNoWeekend As Integer = NewStaff(intLocationID, "NoWeekend" & strTag, 9, 0.5), intWeekends As Integer = NewStaff(intLocationID, "Weekends" & strTag, 9, 0.5)
         AddStaff(objBrowser, intRosterID, intNoWeekend, intAllDay, 1, 1)
         For Each intDay As Integer In {6, 7}
