@@ -636,22 +636,22 @@ Public MustInherit Class CalendarModule
 
     Sub AddAllDays()
         Dim intCurrentMonth, intCounter, intDays As Integer
-        Dim intMonth, intTD, intTy, intTm, intCYear, intCMonth As Integer
+        Dim intFirstDay, intToday, intBlankCells, intLastDay, intCYear, intCMonth As Integer
         Dim intRegion As Integer = CInt(System.Configuration.ConfigurationSettings.AppSettings("Region"))
         Dim thisday As Label
         Dim anchorDate As HtmlAnchor
         Dim thisTable As HtmlTable
-        Dim daCurrent, dStart, strEvents, strLink As String
+        Dim daCurrent, dStart, strEventDate, strLink As String
         Dim oDateFormat As New DateFormat
         Dim hypLinkEvents As HyperLink
         Dim strSplit() As String
-        Dim strCounter As Integer
+        Dim intIndex As Integer
 
         oDateFormat.Region = intRegion
 
         intCYear = CInt(hdnYear.Value)
         intCMonth = CInt(hdnMonth.Value)
-        intMonth = 1
+        intFirstDay = 1
 
         If intCMonth = 13 Then
             intCMonth = Month(Now)
@@ -661,16 +661,16 @@ Public MustInherit Class CalendarModule
             intCurrentMonth = intCMonth
         End If
 
-        dStart = intCYear & "/" & intCMonth & "/" & intMonth
+        dStart = intCYear & "/" & intCMonth & "/" & intFirstDay
         dStart = Format(CDate(dStart), "yyyy/MM/dd")
         If intCYear = Year(Now) And intCMonth = Month(Now) Then
-            intTd = Day(Now)
+            intToday = Day(Now)
         End If
         daCurrent = DateSerial(intCYear, intCMonth, 1)
-        intTy = Weekday(daCurrent, FirstDayOfWeek.Monday) 'First Day Of Month
-        intTm = GetLastDay(dStart)
+        intBlankCells = Weekday(daCurrent, FirstDayOfWeek.Monday) 'First Day Of Month
+        intLastDay = GetLastDay(dStart)
         intCounter = 1 'day Counter
-        While intCounter <= intTm
+        While intCounter <= intLastDay
             tblCalendar.Rows.Add(New HtmlTableRow)
             intDays = 0 'Cell Counter
             Do
@@ -696,20 +696,20 @@ Public MustInherit Class CalendarModule
                 thisTable.Rows(thisTable.Rows.Count - 1).Cells(0).Height = "100%"
                 thisTable.Rows(thisTable.Rows.Count - 1).Cells(0).Attributes("style") = "width:100%;height:100%"
 
-                If intTy > 1 Then
+                If intBlankCells > 1 Then
                     thisday = New Label
                     thisday.CssClass = _strDaysStyle
                     thisday.Text = "&nbsp;"
                     thisTable.Rows(thisTable.Rows.Count - 1).Cells(0).Controls.Add(thisday)
-                    intTy = intTy - 1
+                    intBlankCells = intBlankCells - 1
                 Else
-                    If intCounter > intTm Then
+                    If intCounter > intLastDay Then
                         thisday = New Label
                         thisday.CssClass = _strDaysStyle
                         thisday.Text = "&nbsp;"
                         thisTable.Rows(thisTable.Rows.Count - 1).Cells(0).Controls.Add(thisday)
                     Else
-                        If intCounter = intTd Then
+                        If intCounter = intToday Then
                             anchorDate.Attributes("style") = "text-decoration:none; font-weight: bold; color:" & _strSelectedDColour
                             thisTable.Rows(thisTable.Rows.Count - 1).Cells(0).BgColor = _strSelectedBColour
                         Else
@@ -728,28 +728,28 @@ Public MustInherit Class CalendarModule
                         'to add events into the calendar, if any
                         If ContainEvent(intCYear, intCMonth, intCounter) <> "" Then
                             strSplit = Split(ContainEvent(intCYear, intCMonth, intCounter), ",")
-                            For strCounter = 0 To UBound(strSplit) - 1 Step 2
-                                If IsNumeric(strSplit(strCounter)) Then
-                                    strLink = "Javascript:CmdViewEvent(" & strSplit(strCounter) & ");"
+                            For intIndex = 0 To UBound(strSplit) - 1 Step 2
+                                If IsNumeric(strSplit(intIndex)) Then
+                                    strLink = "Javascript:CmdViewEvent(" & strSplit(intIndex) & ");"
 
                                     hypLinkEvents = New HyperLink
                                     hypLinkEvents.CssClass = "style1"
-                                    hypLinkEvents.Text = strSplit(strCounter + 1) & "<br>"
+                                    hypLinkEvents.Text = strSplit(intIndex + 1) & "<br>"
                                     hypLinkEvents.NavigateUrl = strLink
-                                    If strCounter = 0 Then
-                                        hypLinkEvents.Text = "<br>" & strSplit(strCounter + 1) & "<br>"
+                                    If intIndex = 0 Then
+                                        hypLinkEvents.Text = "<br>" & strSplit(intIndex + 1) & "<br>"
                                     End If
 
                                     thisTable.Rows(thisTable.Rows.Count - 1).Cells(0).Controls.Add(hypLinkEvents)
                                 End If
                             Next
 
-                            strEvents = intCYear & "/" & intCMonth & "/" & intCounter
+                            strEventDate = intCYear & "/" & intCMonth & "/" & intCounter
 
                             hypLinkEvents = New HyperLink
                             hypLinkEvents.CssClass = "style1"
                             hypLinkEvents.Text = "<br>Show All"
-                            hypLinkEvents.NavigateUrl = "Javascript:CmdShowEvents('" & strEvents & "');"
+                            hypLinkEvents.NavigateUrl = "Javascript:CmdShowEvents('" & strEventDate & "');"
                             thisTable.Rows(thisTable.Rows.Count - 1).Cells(0).Controls.Add(hypLinkEvents)
                         End If
                     End If
@@ -786,11 +786,11 @@ Public MustInherit Class CalendarModule
     End Function
 
     Public Function Get_Keywords() As String
-        Dim intCounter, intCounter2, intRepeat, intNumFields, intWord As Integer
+        Dim intCounter, intLastWord, intLastCategory, intNumFields, intWord As Integer
         Dim strKeyWords As String
         Dim arrKeywords As System.Text.StringBuilder = New System.Text.StringBuilder()
         Dim strSearchFields(10), strSearchFor, strCategories As String
-        Dim blnIsStatic As Boolean
+        Dim blnSplitWords As Boolean
         Dim strValue() As String
         Dim strCat() As String
         Dim intSearchValue As Integer
@@ -825,36 +825,36 @@ Public MustInherit Class CalendarModule
             strSearchFor = Replace(strSearchFor, "'", "''")
             Select Case intSearchValue
                 Case 1 'AND
-                    blnIsStatic = True  'Ensures that Multiple Words will be searched for
+                    blnSplitWords = True  'Ensures that Multiple Words will be searched for
                 Case 2 'OR
-                    blnIsStatic = False
+                    blnSplitWords = False
                 Case Else
-                    blnIsStatic = True  'Ensures that Multiple Words will be searched for
+                    blnSplitWords = True  'Ensures that Multiple Words will be searched for
             End Select
 
 
-            If blnIsStatic = True Then
+            If blnSplitWords = True Then
                 strValue = Split(strSearchFor, " ")
-                intCounter2 = UBound(strValue)
+                intLastWord = UBound(strValue)
             Else
-                intCounter2 = 0
+                intLastWord = 0
                 ReDim strValue(0)
                 strValue(0) = strSearchFor
             End If
 
             'To retrieve the category list
-            intRepeat = -1 'Set to -1 for start
+            intLastCategory = -1 'Set to -1 for start
             If strCategories <> "" Then
                 strCat = Split(strCategories, ",")
-                intRepeat = UBound(strCat)
+                intLastCategory = UBound(strCat)
             End If
 
             If intSearchValue = 1 Then 'setting default value
                 strKeyWords = "("
                 For intCounter = 1 To intNumFields
-                    For intWord = 0 To intCounter2
+                    For intWord = 0 To intLastWord
                         strKeyWords = strKeyWords & "tbl_EventCalendar." & strSearchFields(intCounter) & " Like '%" & strValue(intWord) & "%'"
-                        If (intWord <> intCounter2) And (intCounter2 <> 0) Then
+                        If (intWord <> intLastWord) And (intLastWord <> 0) Then
                             strKeyWords = strKeyWords & " Or "
                         End If
                     Next
@@ -876,8 +876,8 @@ Public MustInherit Class CalendarModule
                 strKeyWords = strKeyWords & ")"
             End If
 
-            If intRepeat <> -1 Then
-                For intCounter = 0 To intRepeat
+            If intLastCategory <> -1 Then
+                For intCounter = 0 To intLastCategory
                     If intCounter = 0 Then
                         strKeyWords = strKeyWords & " And (tbl_EventCalendar.CategoryID = " & Val(strCat(intCounter))
                     Else
@@ -973,13 +973,13 @@ Public MustInherit Class CalendarModule
     Function Show_Events_By_Page(ByVal SortBy)
         Dim intCounter, intSort As Integer
         Dim strArrSort(6, 2) As String
-        Dim dtsNewsList As DataSet
+        Dim dtsEventList As DataSet
         Dim arrParams(5) As SqlParameter
         Dim strSortImage As String
         Dim strWhere As String = ""
 
         Dim strVariableName As String
-        Dim strCheckKey As String
+        Dim strSortFieldName As String
         Dim arrImages(6) As String
         Dim strSortValue As String
         Dim objLabel As Label
@@ -1044,9 +1044,9 @@ Public MustInherit Class CalendarModule
         arrParams(5) = New SqlParameter("@TotalRecords", intTotalRecords)
         arrParams(5).Direction = ParameterDirection.Output
 
-        dtsNewsList = SqlHelper.ExecuteDataset(strConnect, CommandType.StoredProcedure, "sp_Get_Events_By_Page", arrParams)
+        dtsEventList = SqlHelper.ExecuteDataset(strConnect, CommandType.StoredProcedure, "sp_Get_Events_By_Page", arrParams)
         intTotalRecords = arrParams(5).Value    'Retrieve Total Record for Paging
-        dgEventCalendar.DataSource = dtsNewsList.Tables(0).DefaultView
+        dgEventCalendar.DataSource = dtsEventList.Tables(0).DefaultView
 
         'Sort Order and values
         For intCounter = 1 To 6
@@ -1071,16 +1071,16 @@ Public MustInherit Class CalendarModule
         For intCounter = 0 To Request.Form.Count - 1
             strVariableName = Request.Form.Keys(intCounter)
             If InStr(strVariableName, "hdnCSortVal") <> 0 Then
-                strCheckKey = HttpUtility.JavaScriptStringEncode(strVariableName)
+                strSortFieldName = HttpUtility.JavaScriptStringEncode(strVariableName)
                 Exit For
             End If
         Next
 
-        If dtsNewsList.Tables(0).Rows.Count > 0 Then
-            dgEventCalendar.Columns(0).HeaderText = "<a href=""javascript:CmdSortValue('" & strArrSort(2, 1) & "', '" & strCheckKey & "');""" & " title='Click to sort'>Event Title</a>&nbsp;<span class='footer1'>" & strArrSort(2, 2) & "</span>" & arrImages(2)
-            dgEventCalendar.Columns(1).HeaderText = "<a href=""javascript:CmdSortValue('" & strArrSort(3, 1) & "', '" & strCheckKey & "');""" & " title='Click to sort'>Event Category</a>&nbsp;<span class='footer1'>" & strArrSort(3, 2) & "</span>" & arrImages(3)
-            dgEventCalendar.Columns(2).HeaderText = "<a href=""javascript:CmdSortValue('" & strArrSort(4, 1) & "', '" & strCheckKey & "');""" & " title='Click to sort'>Start Date</a>&nbsp;<span class='footer1'>" & strArrSort(4, 2) & "</span>" & arrImages(4)
-            dgEventCalendar.Columns(3).HeaderText = "<a href=""javascript:CmdSortValue('" & strArrSort(5, 1) & "', '" & strCheckKey & "');""" & " title='Click to sort'>End Date</a>&nbsp;<span class='footer1'>" & strArrSort(5, 2) & "</span>" & arrImages(5)
+        If dtsEventList.Tables(0).Rows.Count > 0 Then
+            dgEventCalendar.Columns(0).HeaderText = "<a href=""javascript:CmdSortValue('" & strArrSort(2, 1) & "', '" & strSortFieldName & "');""" & " title='Click to sort'>Event Title</a>&nbsp;<span class='footer1'>" & strArrSort(2, 2) & "</span>" & arrImages(2)
+            dgEventCalendar.Columns(1).HeaderText = "<a href=""javascript:CmdSortValue('" & strArrSort(3, 1) & "', '" & strSortFieldName & "');""" & " title='Click to sort'>Event Category</a>&nbsp;<span class='footer1'>" & strArrSort(3, 2) & "</span>" & arrImages(3)
+            dgEventCalendar.Columns(2).HeaderText = "<a href=""javascript:CmdSortValue('" & strArrSort(4, 1) & "', '" & strSortFieldName & "');""" & " title='Click to sort'>Start Date</a>&nbsp;<span class='footer1'>" & strArrSort(4, 2) & "</span>" & arrImages(4)
+            dgEventCalendar.Columns(3).HeaderText = "<a href=""javascript:CmdSortValue('" & strArrSort(5, 1) & "', '" & strSortFieldName & "');""" & " title='Click to sort'>End Date</a>&nbsp;<span class='footer1'>" & strArrSort(5, 2) & "</span>" & arrImages(5)
 
             dgEventCalendar.DataBind()
         Else
@@ -1106,21 +1106,21 @@ Public MustInherit Class CalendarModule
         If objArgs.Item.ItemType = ListItemType.Item Or objArgs.Item.ItemType = ListItemType.AlternatingItem Then
             Dim oDateFormat As New DateFormat
             Dim row As DataRowView
-            Dim objPlaceHolder As Label
-            Dim objPlaceHolder1 As Label
+            Dim lblStartDate As Label
+            Dim lblEndDate As Label
 
             oDateFormat.Region = intRegion
             row = objArgs.Item.DataItem
-            objPlaceHolder = objArgs.Item.FindControl("lblStartDate")
-            objPlaceHolder1 = objArgs.Item.FindControl("lblEndDate")
+            lblStartDate = objArgs.Item.FindControl("lblStartDate")
+            lblEndDate = objArgs.Item.FindControl("lblEndDate")
             objArgs.Item.Attributes("title") = "Double click to view details"
             objArgs.Item.Attributes("onMouseOver") = "this.style.cursor='hand'"
             objArgs.Item.Attributes("onClick") = "CmdRecordClick(this)"
             objArgs.Item.Attributes("ondblClick") = "CmdViewEvent('" & row("EventID") & "')"
             objArgs.Item.Cells(0).Text = Server.HtmlEncode("" & row("EventTitle"))
             objArgs.Item.Cells(1).Text = Server.HtmlEncode("" & row("CategoryTitle"))
-            objPlaceHolder.Text = oDateFormat.DisplayShortFormat(row("EventStartDate"))
-            objPlaceHolder1.Text = oDateFormat.DisplayShortFormat(row("EventEndDate"))
+            lblStartDate.Text = oDateFormat.DisplayShortFormat(row("EventStartDate"))
+            lblEndDate.Text = oDateFormat.DisplayShortFormat(row("EventEndDate"))
         End If
     End Sub
 
@@ -1169,7 +1169,7 @@ Public MustInherit Class CalendarModule
 
         lblPageNum.Text = txtPageNum.Value
         hdnMaxPages.Value = Math.Ceiling(intTotalRecords / _intRecordsPerPage)
-        lblNumPages.Text = hdnMaxPages.Value.ToString
+        lblNumPages.Text = hdnMaxPages.Value
         lblNumRecords.Text = intTotalRecords.ToString
     End Function
 
@@ -1206,13 +1206,12 @@ Public MustInherit Class CalendarModule
     Function Check_All_Search_CheckBoxes()
         Dim intCounter, intMaxValue As Integer
         Dim chkTemp As CheckBox
-        Dim hdnCats As New HtmlInputHidden
+        Dim hdnCats As HtmlInputHidden
 
         tblPager.Visible = False
         dgEventCalendar.Visible = False
 
         hdnCats = Me.FindControl("hdnNumCats")
-        chkTemp = New CheckBox
         If IsNumeric(hdnCats.Value) Then
             intMaxValue = CInt(hdnCats.Value)
         End If
@@ -1229,13 +1228,12 @@ Public MustInherit Class CalendarModule
     Sub btnClearAll_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnClearAll.Click
         Dim intCount, intCMax As Integer
         Dim chkTemp As CheckBox
-        Dim hdnCats As New HtmlInputHidden
+        Dim hdnCats As HtmlInputHidden
 
         tblPager.Visible = False
         dgEventCalendar.Visible = False
 
         hdnCats = Me.FindControl("hdnNumCats")
-        chkTemp = New CheckBox
         If IsNumeric(hdnCats.Value) Then
             intCMax = CInt(hdnCats.Value)
         End If
@@ -1284,9 +1282,7 @@ Public MustInherit Class CalendarModule
         Dim hdnCategory As HtmlInputHidden
         Dim strCategory As String = ""
 
-        hdnCategory = New HtmlInputHidden
         hdnCategory = Me.FindControl("hdnNumCats")
-        chkCategory = New CheckBox
         If IsNumeric(hdnCategory.Value) Then
             intMaxNumber = CInt(hdnCategory.Value)
         End If
@@ -1311,7 +1307,7 @@ Public MustInherit Class CalendarModule
         Dim strSQL, strTitle, strDescription, strCategoryID, strNewCatID, strNewCatTitle, strNewCatDescription As String
         Dim strNewCatID2, strNewCatTitle2, strNewCatDescription2 As String
         Dim intMaxCategory, intCount, intControl As Integer
-        Dim objCategoryList As HtmlInputHidden
+        Dim hdnNumCats As HtmlInputHidden
         Dim tblCategories As HtmlTable
         Dim rowCategory As HtmlTableRow
 
@@ -1363,7 +1359,6 @@ Public MustInherit Class CalendarModule
             End If
 
             If intCount Mod 2 <> 0 Or intCount = dtsCategory.Tables(0).Rows.Count - 1 Then
-                rowCategory = New HtmlTableRow
                 rowCategory = AddCategoryRow(intControl, strNewCatID, strNewCatTitle, strNewCatDescription, strNewCatID2, strNewCatTitle2, strNewCatDescription2)
                 tblCategories.Rows.Add(rowCategory)
                 strNewCatID = ""
@@ -1377,10 +1372,10 @@ Public MustInherit Class CalendarModule
         Next
         dtsCategory = Nothing
 
-        objCategoryList = New HtmlInputHidden
-        objCategoryList.ID = "hdnNumCats"
-        objCategoryList.Value = intMaxCategory.ToString()
-        plcCategories.Controls.Add(objCategoryList)
+        hdnNumCats = New HtmlInputHidden
+        hdnNumCats.ID = "hdnNumCats"
+        hdnNumCats.Value = intMaxCategory.ToString()
+        plcCategories.Controls.Add(hdnNumCats)
         plcCategories.Controls.Add(tblCategories)
     End Function
 

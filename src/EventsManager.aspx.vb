@@ -67,8 +67,8 @@ Public Class EventsManager
             Response.Redirect("../../denied.aspx?ErrorID=1001")
         End If
 
-        Dim intEventID As String
-        Dim intOwner As String
+        Dim strEventID As String
+        Dim strOwner As String
 
         selASites.Items.Clear()
         Set_AvailableSites()
@@ -77,23 +77,23 @@ Public Class EventsManager
 
         If Not Page.IsPostBack Then
 
-            intEventID = Trim(Request.QueryString("EventID"))
-            intOwner = Trim(Request.QueryString("Owner"))
+            strEventID = Trim(Request.QueryString("EventID"))
+            strOwner = Trim(Request.QueryString("Owner"))
             hdnVMode.Value = Trim(Request.QueryString("EMode"))
 
-            If intEventID <> "" Then
-                If IsNumeric(intEventID) Then
-                    If Check_EventID(intEventID) Then
+            If strEventID <> "" Then
+                If IsNumeric(strEventID) Then
+                    If Check_EventID(strEventID) Then
 
-                        hdnEventID.Value = CInt(intEventID)
+                        hdnEventID.Value = CInt(strEventID)
                         If Request.QueryString("strAction") = "Delete" Then
                             Delete_Image(hdnEventID.Value)
                         End If
 
-                        Set_PublishSites(intEventID)
-                        Set_EventCalendar(intEventID)
+                        Set_PublishSites(strEventID)
+                        Set_EventCalendar(strEventID)
 
-                        If intOwner = "0" And Not Request.QueryString("strAction") = "Delete" Then
+                        If strOwner = "0" And Not Request.QueryString("strAction") = "Delete" Then
                         End If
 
                     Else
@@ -207,10 +207,10 @@ Public Class EventsManager
     Function Save_PublishSite(ByVal EventID)
         Dim arrSites() As String
         Dim intSite As Integer
-        Dim intSites As Integer
+        Dim intRows As Integer
 
         strSQL = "Delete From tbl_EventPublish Where EventID = " & EventID
-        intSites = SqlHelper.ExecuteNonQuery(strConnect, CommandType.Text, strSQL)
+        intRows = SqlHelper.ExecuteNonQuery(strConnect, CommandType.Text, strSQL)
 
         arrSites = Split(hdnSiteID.Value, ",")
 
@@ -218,7 +218,7 @@ Public Class EventsManager
             If Not arrSites(intSite) = "" Then
                 If IsNumeric(arrSites(intSite)) Then
                     strSQL = "Insert Into tbl_EventPublish (ItemID, EventID) Values (" & arrSites(intSite) & ", '" & EventID & "')"
-                    intSites = SqlHelper.ExecuteNonQuery(strConnect, CommandType.Text, strSQL)
+                    intRows = SqlHelper.ExecuteNonQuery(strConnect, CommandType.Text, strSQL)
                 End If
             End If
         Next
@@ -395,15 +395,15 @@ Public Class EventsManager
         Dim objFile As HttpPostedFile
         Dim strFile As String
         Dim arrFields(4) As SqlParameter
-        Dim intField1 As Integer
-        Dim intField2 As Integer
-        Dim intField3 As Integer
+        Dim intFileSize As Integer
+        Dim intWidth As Integer
+        Dim intHeight As Integer
         Dim intFile As Integer
         Dim intAffected As Integer
         Dim intStart As Integer
 
         Dim intLength As Integer
-        Dim strImage As System.Drawing.Image
+        Dim imgUpload As System.Drawing.Image
         Dim objStream As Stream
 
         Dim files As HttpFileCollection = Request.Files
@@ -413,8 +413,8 @@ Public Class EventsManager
                 Select Case objFile.ContentType
                     Case "image/gif", "image/pjpeg", "image/jpeg"
 
-                        intField1 = objFile.ContentLength
-                        Dim bytStream(intField1 - 1) As Byte
+                        intFileSize = objFile.ContentLength
+                        Dim bytStream(intFileSize - 1) As Byte
 
                         strFile = objFile.FileName
                         intLength = Len(strFile)
@@ -422,12 +422,12 @@ Public Class EventsManager
                         strFile = Mid(strFile, intStart + 1, intLength - intStart)
 
                         objStream = objFile.InputStream
-                        objStream.Read(bytStream, 0, intField1)
+                        objStream.Read(bytStream, 0, intFileSize)
                         objStream.Position = 0
-                        strImage = System.Drawing.Image.FromStream(objStream)
-                        intField2 = strImage.Width
-                        intField3 = strImage.Height
-                        strImage.Dispose()
+                        imgUpload = System.Drawing.Image.FromStream(objStream)
+                        intWidth = imgUpload.Width
+                        intHeight = imgUpload.Height
+                        imgUpload.Dispose()
 
                         strSQL = "UPDATE tbl_EventCalendar Set EventFile1 = @EventFile1, EventImage1 = @EventImage1, EventSize1 = @EventSize1, EventWidth1 = @EventWidth1, EventHeight1 = @EventHeight1 Where EventID = " & EventID
 
@@ -436,11 +436,11 @@ Public Class EventsManager
                         arrFields(1) = New SqlClient.SqlParameter("@EventImage1", SqlDbType.Image, bytStream.Length, "EventImage1")
                         arrFields(1).Value = bytStream
                         arrFields(2) = New SqlClient.SqlParameter("@EventSize1", SqlDbType.Int, 4, "EventSize1")
-                        arrFields(2).Value = intField1
+                        arrFields(2).Value = intFileSize
                         arrFields(3) = New SqlClient.SqlParameter("@EventWidth1", SqlDbType.Int, 4, "EventWidth1")
-                        arrFields(3).Value = intField2
+                        arrFields(3).Value = intWidth
                         arrFields(4) = New SqlClient.SqlParameter("@EventHeight1", SqlDbType.Int, 4, "EventHeight1")
-                        arrFields(4).Value = intField3
+                        arrFields(4).Value = intHeight
 
                         intAffected = SqlHelper.ExecuteNonQuery(strConnect, CommandType.Text, strSQL, arrFields)
                 End Select

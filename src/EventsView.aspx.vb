@@ -53,14 +53,14 @@ Public Class EventsView
         ' postback shows no close button.
         If Not Page.IsPostBack Then
 
-            dim intEventID as object = request.querystring("EventID")
+            dim strEventID as object = request.querystring("EventID")
             ' mode=1 hides the close button.
             if request.querystring("mode")=1 then
                 btnClose.Visible = "false"
             end if
 
-            If IsNumeric(intEventID) then
-                Get_Event(CInt(intEventID))
+            If IsNumeric(strEventID) then
+                Get_Event(CInt(strEventID))
             End If
 
             ' The close row is added after Get_Event so it always comes below the optional URL,

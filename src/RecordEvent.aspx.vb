@@ -91,7 +91,7 @@ Public Class RecordEvent
     ''' Otherwise it inserts the event unpublished, then stores any uploaded image.
     ''' </summary>
     Function Save_EventDetails() As Boolean
-        Dim strEventDetails(13), strData, strValues, strCurrentDate As String
+        Dim strEventDetails(13), strFields, strValues, strCurrentDate As String
         Dim objDateFormat As New DateFormat
         objDateFormat.Region = System.Configuration.ConfigurationSettings.AppSettings("Region")
         strCurrentDate = Now
@@ -126,7 +126,7 @@ Public Class RecordEvent
             ' including the space. A summary with no space becomes empty.
             If Len(strEventDetails(5)) = 40 Then strEventDetails(5) = Mid(strEventDetails(5), 1, InStrRev(strEventDetails(5), " ", -1, CompareMethod.Text))
 
-            strData = "(EventTitle, CategoryID, EventLocation, EventStartDate, EventEndDate, EventSummary, EventDetails, EventTime, EventCost, EventLink, EventEmail, EventContact, DateEntered, LastEdit, EventPublish)"
+            strFields = "(EventTitle, CategoryID, EventLocation, EventStartDate, EventEndDate, EventSummary, EventDetails, EventTime, EventCost, EventLink, EventEmail, EventContact, DateEntered, LastEdit, EventPublish)"
             strValues = "(@EventTitle, @CategoryID, @EventLocation, @EventStartDate, @EventEndDate, @EventSummary, @EventDetails, @EventTime, @EventCost, @EventLink, @EventEmail, @EventContact, @DateEntered, @LastEdit, @EventPublish)"
             Dim sqlParams(14) As SqlClient.SqlParameter
             sqlParams(0) = New SqlClient.SqlParameter("@EventTitle", strEventDetails(0))
@@ -147,7 +147,7 @@ Public Class RecordEvent
             sqlParams(14) = New SqlClient.SqlParameter("@EventPublish", strEventDetails(13))
             ' The insert and the select run in one batch, so @@IDENTITY refers to this insert's
             ' new EventID.
-            strSQL = "Insert Into tbl_EventCalendar " & strData & " Values " & strValues & ";Select EventID From tbl_EventCalendar Where EventID = @@IDENTITY"
+            strSQL = "Insert Into tbl_EventCalendar " & strFields & " Values " & strValues & ";Select EventID From tbl_EventCalendar Where EventID = @@IDENTITY"
             Dim dtrIDCheck As SqlClient.SqlDataReader = SqlHelper.ExecuteReader(strConnect, CommandType.Text, strSQL, sqlParams)
 
             'Retrieve Event ID
@@ -178,18 +178,18 @@ Public Class RecordEvent
         Dim mbyFile1() As Byte
         Dim strFileName, strFileType, strTemp As String
         Dim intFileStartPos, intFileEndPos, intLength As Integer
-        Dim objFile As System.IO.Stream
+        Dim objStream As System.IO.Stream
         Dim intHeight, intWidth As Integer
         Dim imgTemp As System.Drawing.Image
         Dim intAllowedFileSize As Integer = System.Configuration.ConfigurationSettings.AppSettings("UploadSize")
-        Dim myRequest As Web.HttpFileCollection
+        Dim myFiles As Web.HttpFileCollection
         Dim myPostedFile As Web.HttpPostedFile
         Dim sqlParam(4) As SqlClient.SqlParameter
 
-        myRequest = Request.Files
+        myFiles = Request.Files
 
-        For intLoop = 0 To myRequest.Count - 1
-            myPostedFile = myRequest.Item(intLoop)
+        For intLoop = 0 To myFiles.Count - 1
+            myPostedFile = myFiles.Item(intLoop)
             Select Case myPostedFile.ContentType
                 Case "image/gif", "image/pjpeg", "image/jpeg"
                     intFileSize = myPostedFile.ContentLength
@@ -204,16 +204,16 @@ Public Class RecordEvent
                         ' may include a client path. With no backslash, InStrRev gives 0 and the
                         ' whole name stays.
                         strFileName = Mid(strFileName, intFileStartPos + 1, intFileEndPos - intFileStartPos)
-                        objFile = myPostedFile.InputStream
-                        objFile.Read(mbyFile1, 0, intFileSize)
+                        objStream = myPostedFile.InputStream
+                        objStream.Read(mbyFile1, 0, intFileSize)
 
                         Select Case myPostedFile.ContentType
                             Case "image/gif", "image/pjpeg", "image/jpeg"
                                 Try
                                     ' Read left the stream at its end, so it must be rewound
                                     ' before FromStream can decode the image.
-                                    objFile.Position = 0
-                                    imgTemp = System.Drawing.Image.FromStream(objFile)
+                                    objStream.Position = 0
+                                    imgTemp = System.Drawing.Image.FromStream(objStream)
                                     intWidth = imgTemp.Width
                                     intHeight = imgTemp.Height
                                     imgTemp.Dispose()
@@ -239,7 +239,7 @@ Public Class RecordEvent
                             sqlParam(4) = New SqlClient.SqlParameter("@EventImage1", SqlDbType.Image, mbyFile1.Length, "EventImage1")
                             sqlParam(4).Value = mbyFile1
 
-                            Dim intput As Integer = SqlHelper.ExecuteNonQuery(strConnect, CommandType.Text, strSQL, sqlParam)
+                            Dim intRows As Integer = SqlHelper.ExecuteNonQuery(strConnect, CommandType.Text, strSQL, sqlParam)
                         End If
                     End If
             End Select
@@ -248,12 +248,11 @@ Public Class RecordEvent
 
     Function SendNotificationEmail()
         Dim objSendMail As SendEmail
-        Dim strSubject, strText, strFrom As String
+        Dim strMessage, strText, strFrom As String
 
         ' The administrator address is used as both sender and recipient.
         Dim strEmailTo As String = System.Configuration.ConfigurationSettings.AppSettings("SysAdminEmail")
 
-        strSubject = ""
         objSendMail = New SendEmail
         objSendMail.EmailFormat = "HTML"
         objSendMail.FromEmail = strEmailTo
@@ -262,8 +261,8 @@ Public Class RecordEvent
         objSendMail.RecipientName = "Administrator"
         objSendMail.EmailRecipientType = "To"
 
-        strSubject = "New event posted for publishing, please review!"
-        objSendMail.EmailMessage = objSendMail.ReplaceTags(strSubject, strEmailTo)
+        strMessage = "New event posted for publishing, please review!"
+        objSendMail.EmailMessage = objSendMail.ReplaceTags(strMessage, strEmailTo)
         objSendMail.EmailSubject = "New Event Posted"
         objSendMail.SendEmailTo()
 

@@ -298,12 +298,12 @@ Public Class EventsMain
             arrImage(intCounter) = strImage
         Next
 
-        dgEventCalendar.Columns(2).HeaderText = "<a href='javascript:cmdSort(" & arrOrder(1, 1).ToString() & ");' class='bold1' style='text-decoration:none' title='Click to sort'>EventID</a>&nbsp;<span class='footer1'>" & arrOrder(1, 2) & "</span>" & arrImage(1)
-        dgEventCalendar.Columns(3).HeaderText = "<a href='javascript:cmdSort(" & arrOrder(2, 1).ToString() & ");' class='bold1' style='text-decoration:none' title='Click to sort'>Event Title</a>&nbsp;<span class='footer1'>" & arrOrder(2, 2) & "</span>" & arrImage(2)
-        dgEventCalendar.Columns(4).HeaderText = "<a href='javascript:cmdSort(" & arrOrder(3, 1).ToString() & ");' class='bold1' style='text-decoration:none' title='Click to sort'>Event Category</a>&nbsp;<span class='footer1'>" & arrOrder(3, 2) & "</span>" & arrImage(3)
-        dgEventCalendar.Columns(5).HeaderText = "<a href='javascript:cmdSort(" & arrOrder(4, 1).ToString() & ");' class='bold1' style='text-decoration:none' title='Click to sort'>Start Date</a>&nbsp;<span class='footer1'>" & arrOrder(4, 2) & "</span>" & arrImage(4)
-        dgEventCalendar.Columns(6).HeaderText = "<a href='javascript:cmdSort(" & arrOrder(5, 1).ToString() & ");' class='bold1' style='text-decoration:none' title='Click to sort'>End Date</a>&nbsp;<span class='footer1'>" & arrOrder(5, 2) & "</span>" & arrImage(5)
-        dgEventCalendar.Columns(7).HeaderText = "<a href='javascript:cmdSort(" & arrOrder(6, 1).ToString() & ");' class='bold1' style='text-decoration:none' title='Click to sort'>Published</a>&nbsp;<span class='footer1'>" & arrOrder(5, 2) & "</span>" & arrImage(6)
+        dgEventCalendar.Columns(2).HeaderText = "<a href='javascript:cmdSort(" & arrOrder(1, 1) & ");' class='bold1' style='text-decoration:none' title='Click to sort'>EventID</a>&nbsp;<span class='footer1'>" & arrOrder(1, 2) & "</span>" & arrImage(1)
+        dgEventCalendar.Columns(3).HeaderText = "<a href='javascript:cmdSort(" & arrOrder(2, 1) & ");' class='bold1' style='text-decoration:none' title='Click to sort'>Event Title</a>&nbsp;<span class='footer1'>" & arrOrder(2, 2) & "</span>" & arrImage(2)
+        dgEventCalendar.Columns(4).HeaderText = "<a href='javascript:cmdSort(" & arrOrder(3, 1) & ");' class='bold1' style='text-decoration:none' title='Click to sort'>Event Category</a>&nbsp;<span class='footer1'>" & arrOrder(3, 2) & "</span>" & arrImage(3)
+        dgEventCalendar.Columns(5).HeaderText = "<a href='javascript:cmdSort(" & arrOrder(4, 1) & ");' class='bold1' style='text-decoration:none' title='Click to sort'>Start Date</a>&nbsp;<span class='footer1'>" & arrOrder(4, 2) & "</span>" & arrImage(4)
+        dgEventCalendar.Columns(6).HeaderText = "<a href='javascript:cmdSort(" & arrOrder(5, 1) & ");' class='bold1' style='text-decoration:none' title='Click to sort'>End Date</a>&nbsp;<span class='footer1'>" & arrOrder(5, 2) & "</span>" & arrImage(5)
+        dgEventCalendar.Columns(7).HeaderText = "<a href='javascript:cmdSort(" & arrOrder(6, 1) & ");' class='bold1' style='text-decoration:none' title='Click to sort'>Published</a>&nbsp;<span class='footer1'>" & arrOrder(5, 2) & "</span>" & arrImage(6)
         dgEventCalendar.Columns(8).HeaderText = "<a href='javascript:cmdDelete();' class='bold1' style='text-decoration:none' title='Click to archive'>Delete</a>"
 
 
@@ -355,7 +355,7 @@ Public Class EventsMain
             If IsDBNull(objRowView("EventID")) = False Then
                 Dim strID As String = objRowView("EventID")
                 lblEventID.Text = strID
-                Dim strTempID As String = "cmdViewEvents('" & strID.ToString() & "');"
+                Dim strTempID As String = "cmdViewEvents('" & strID & "');"
                 imgEdit.Attributes.Add("onMouseOver", "this.style.cursor='hand'")
                 imgEdit.Attributes.Add("onClick", strTempID)
                 lblStartDate.Text = objFormat.DisplayShortFormat(objRowView("EventStartDate"))
