@@ -20,7 +20,7 @@ Public Class ManageRoster
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         If IsNothing(Session("ERS_USER")) Then
             Response.Redirect("denied.aspx?ErrorID=1001")
-        ElseIf Session("ERS_USER").UserType <> 1 And Session("ERS_USER").UserType <> 2 Then
+        ElseIf Session("ERS_USER").UserType <> UserType.Admin And Session("ERS_USER").UserType <> UserType.SuperUser Then
             Response.Redirect("denied.aspx")
         End If
         objDateFormat.Region = CInt(System.Configuration.ConfigurationSettings.AppSettings("Region"))

@@ -105,7 +105,7 @@ Public Class Roster
         Else
             ' UserType 1 or 2 marks an administrator. Other users lose the auto-create and
             ' validate buttons and get no add or delete links.
-            If Session("ERS_USER").UserType = 1 Or Session("ERS_USER").UserType = 2 Then
+            If Session("ERS_USER").UserType = UserType.Admin Or Session("ERS_USER").UserType = UserType.SuperUser Then
                 blnAdmin = True
             Else
                 btnAutoCreate.Visible = False
@@ -225,13 +225,13 @@ Public Class Roster
 
         'Purpose to display the Roster information for the selected period
         Dim arrRosterParams(1) As SqlClient.SqlParameter
-        Dim dtTempDate As DateTime
+        Dim dtStartDate As DateTime
         Dim intDayNo As Integer
         Dim intLocationID, intShiftID, intMinStaff, intMaxStaff As Integer
         Dim strStartTime, strEndTime As String
         Dim blnIsCoordinatorShift As Boolean = False
         Dim ds As DataSet
-        Dim intWeekcount As Integer
+        Dim intShiftRow As Integer
 
         arrRosterParams(0) = New SqlClient.SqlParameter("@RosterID", CInt(hdnRosterID.Value))
         If IsNumeric(hdnViewType.Value) Then
@@ -243,37 +243,37 @@ Public Class Roster
         End If
 
         'Get Start Date
-        dtTempDate = objDateFormat.CorrectFormat(hdnSDate.Value)
+        dtStartDate = objDateFormat.CorrectFormat(hdnSDate.Value)
 
         ds = SqlHelper.ExecuteDataset(strConnect, CommandType.StoredProcedure, "sp_Get_ShiftTimes_ByDayView", arrRosterParams)
 
         ' Each row is one shift, not one week.
-        For intWeekcount = 0 To ds.Tables(0).Rows.Count - 1
+        For intShiftRow = 0 To ds.Tables(0).Rows.Count - 1
             ' Weekday of the roster start. Each page starts a whole number of weeks later, so
             ' this is also the weekday of the page's first column.
-            intDayNo = Weekday(dtTempDate, Microsoft.VisualBasic.FirstDayOfWeek.Monday)
+            intDayNo = Weekday(dtStartDate, Microsoft.VisualBasic.FirstDayOfWeek.Monday)
 
             ' Each shift's own flag, as Setup_WeekDayRosterView reads it.
-            If Not IsDBNull(ds.Tables(0).Rows(intWeekcount)("IsCoordinatorShift")) Then
-                blnIsCoordinatorShift = ds.Tables(0).Rows(intWeekcount)("IsCoordinatorShift")
+            If Not IsDBNull(ds.Tables(0).Rows(intShiftRow)("IsCoordinatorShift")) Then
+                blnIsCoordinatorShift = ds.Tables(0).Rows(intShiftRow)("IsCoordinatorShift")
             Else
                 blnIsCoordinatorShift = False
             End If
 
-            intLocationID = ds.Tables(0).Rows(intWeekcount)("fkLocationID")
-            intShiftID = ds.Tables(0).Rows(intWeekcount)("fkShiftID")
-            intMinStaff = ds.Tables(0).Rows(intWeekcount)("MinNoOfStaff")
-            intMaxStaff = ds.Tables(0).Rows(intWeekcount)("MaxNoOfStaff")
+            intLocationID = ds.Tables(0).Rows(intShiftRow)("fkLocationID")
+            intShiftID = ds.Tables(0).Rows(intShiftRow)("fkShiftID")
+            intMinStaff = ds.Tables(0).Rows(intShiftRow)("MinNoOfStaff")
+            intMaxStaff = ds.Tables(0).Rows(intShiftRow)("MaxNoOfStaff")
 
             ' Times are formatted as long time so they can later be appended to a date string.
-            strStartTime = FormatDateTime(CDate(ds.Tables(0).Rows(intWeekcount)("StartTime")), Microsoft.VisualBasic.DateFormat.LongTime)
-            strEndTime = FormatDateTime(CDate(ds.Tables(0).Rows(intWeekcount)("EndTime")), Microsoft.VisualBasic.DateFormat.LongTime)
+            strStartTime = FormatDateTime(CDate(ds.Tables(0).Rows(intShiftRow)("StartTime")), Microsoft.VisualBasic.DateFormat.LongTime)
+            strEndTime = FormatDateTime(CDate(ds.Tables(0).Rows(intShiftRow)("EndTime")), Microsoft.VisualBasic.DateFormat.LongTime)
 
             tblRoster.Rows.Add(New System.Web.UI.HtmlControls.HtmlTableRow)
 
             Dim intCt As Integer
             ' Up to seven days, fewer on a last page that ends with the roster.
-            For intCt = 1 To Math.Min(7, DateDiff("d", dtTempDate, objDateFormat.CorrectFormat(hdnEDate.Value)) + 1 - (intPageNum - 1) * 7)
+            For intCt = 1 To Math.Min(7, DateDiff("d", dtStartDate, objDateFormat.CorrectFormat(hdnEDate.Value)) + 1 - (intPageNum - 1) * 7)
                 If DayShiftExists(intShiftID, intDayNo) = True Then
                     Call InitialiseDefaultData(intShiftID, intDayNo, intCt, intMinStaff, strStartTime, strEndTime, blnIsCoordinatorShift)
                 End If
@@ -433,7 +433,7 @@ Public Class Roster
     ''' </summary>
     Public Function Setup_WeekDayRosterView()
 
-        Dim intWeek As Integer = 7
+        Dim intDayCount As Integer = 7
         Dim StartDate As DateTime
         Dim intWeekDay As Integer
         Dim blnIsCoordinatorShift As Boolean = False
@@ -451,7 +451,7 @@ Public Class Roster
         If intPageNum = intTotalRecords Then
             If IsNumeric(hdnRemainder.Value) Then
                 If CInt(hdnRemainder.Value) > 0 Then
-                    intWeek = CInt(hdnRemainder.Value)
+                    intDayCount = CInt(hdnRemainder.Value)
                 End If
             End If
         End If
@@ -465,7 +465,7 @@ Public Class Roster
             tblRoster.Rows.Add(New System.Web.UI.HtmlControls.HtmlTableRow)
             Dim intCt As Integer
 
-            For intCt = 0 To intWeek
+            For intCt = 0 To intDayCount
                 If intCounter = 0 Then
                     'Display WeekDay Names Here
                     If intCt = 0 Then 'column 0 displays just blank
@@ -612,31 +612,31 @@ Public Class Roster
         Dim ds As DataSet = SqlHelper.ExecuteDataset(strConnect, CommandType.StoredProcedure, "sp_Get_ShiftTimes_ByDayView", arrRosterParams)
         Dim intCount As Integer = ds.Tables(0).Rows.Count
 
-        Dim intWeekcount, intRows As Integer
-        For intWeekcount = 0 To intCount - 1
+        Dim intShiftRow, intColumn As Integer
+        For intShiftRow = 0 To intCount - 1
             ' Each shift row restarts at the weekday of the page's first day.
             intWeekDay = Weekday(StartDate, Microsoft.VisualBasic.FirstDayOfWeek.Monday)
-            intLocationID = ds.Tables(0).Rows(intWeekcount)("fkLocationID")
-            intShiftID = ds.Tables(0).Rows(intWeekcount)("fkShiftID")
-            intMinStaff = ds.Tables(0).Rows(intWeekcount)("MinNoOfStaff")
-            intMaxStaff = ds.Tables(0).Rows(intWeekcount)("MaxNoOfStaff")
+            intLocationID = ds.Tables(0).Rows(intShiftRow)("fkLocationID")
+            intShiftID = ds.Tables(0).Rows(intShiftRow)("fkShiftID")
+            intMinStaff = ds.Tables(0).Rows(intShiftRow)("MinNoOfStaff")
+            intMaxStaff = ds.Tables(0).Rows(intShiftRow)("MaxNoOfStaff")
 
-            blnIsCoordinatorShift = CBool(ds.Tables(0).Rows(intWeekcount)("IsCoordinatorShift"))
+            blnIsCoordinatorShift = CBool(ds.Tables(0).Rows(intShiftRow)("IsCoordinatorShift"))
 
-            strStartTime = FormatDateTime(CDate(ds.Tables(0).Rows(intWeekcount)("StartTime")), Microsoft.VisualBasic.DateFormat.LongTime)
-            strEndTime = FormatDateTime(CDate(ds.Tables(0).Rows(intWeekcount)("EndTime")), Microsoft.VisualBasic.DateFormat.LongTime)
+            strStartTime = FormatDateTime(CDate(ds.Tables(0).Rows(intShiftRow)("StartTime")), Microsoft.VisualBasic.DateFormat.LongTime)
+            strEndTime = FormatDateTime(CDate(ds.Tables(0).Rows(intShiftRow)("EndTime")), Microsoft.VisualBasic.DateFormat.LongTime)
 
             tblRoster.Rows.Add(New System.Web.UI.HtmlControls.HtmlTableRow)
-            ' Column 0 is the shift label; columns 1 to intWeek are days.
-            For intRows = 0 To intWeek
+            ' Column 0 is the shift label; columns 1 to intDayCount are days.
+            For intColumn = 0 To intDayCount
                 Dim strHoliday As String
-                If intRows = 0 Then 'column 0 displays the shift
+                If intColumn = 0 Then 'column 0 displays the shift
 
                     Dim lblShift As New Label
                     lblShift.CssClass = "bold1"
                     ' Shows the shift time, then minimum and maximum staff in brackets, e.g.
                     ' "(2) (4)".
-                    lblShift.Text = "<span id=" & """" & "lblShift" & intShiftID & """" & ">" & ds.Tables(0).Rows(intWeekcount)("ShiftTime") & "</span><br>(" & intMinStaff & ") (" & intMaxStaff & ")"
+                    lblShift.Text = "<span id=" & """" & "lblShift" & intShiftID & """" & ">" & ds.Tables(0).Rows(intShiftRow)("ShiftTime") & "</span><br>(" & intMinStaff & ") (" & intMaxStaff & ")"
                     tblRoster.Rows(tblRoster.Rows.Count - 1).Cells.Add(New System.Web.UI.HtmlControls.HtmlTableCell)
                     tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(0).Align = "center"
                     tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(0).VAlign = "top"
@@ -647,7 +647,7 @@ Public Class Roster
 
                 Else
                     ' Date of this column. The holiday lookup runs once per shift row and day.
-                    strHoliday = IsPublicHoliday(objDateFormat.DisplayShortFormat(StartDate.AddDays(intRows - 1)))
+                    strHoliday = IsPublicHoliday(objDateFormat.DisplayShortFormat(StartDate.AddDays(intColumn - 1)))
 
                     If strHoliday = "" Then
                         ' Cells are shaded #CCCCCC when the shift does not run on this
@@ -662,51 +662,51 @@ Public Class Roster
                             ' Unique per shift and weekday within the page.
                             tblStaffCell.ID = "tblStaffCell" & intShiftID & "_" & intWeekDay
                             tblRoster.Rows(tblRoster.Rows.Count - 1).Cells.Add(New System.Web.UI.HtmlControls.HtmlTableCell)
-                            tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intRows).Align = "center"
-                            tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intRows).VAlign = "top"
-                            tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intRows).NoWrap = True
-                            tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intRows).Visible = True
-                            tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intRows).BgColor = "#FFFFFF"
+                            tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intColumn).Align = "center"
+                            tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intColumn).VAlign = "top"
+                            tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intColumn).NoWrap = True
+                            tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intColumn).Visible = True
+                            tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intColumn).BgColor = "#FFFFFF"
                             ' The cell is added to the row before this call because
                             ' GetStaffName shades it through
                             ' tblRoster.Rows(last).Cells(RosterColumnID); building the staff
                             ' table first would point that index past the row's cells.
-                            tblStaffCell = GetStaffName(intShiftID, intWeekDay, intMaxStaff, blnIsCoordinatorShift, tblStaffCell, intRows, strStartTime, strEndTime)
-                            tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intRows).Controls.Add(tblStaffCell)
+                            tblStaffCell = GetStaffName(intShiftID, intWeekDay, intMaxStaff, blnIsCoordinatorShift, tblStaffCell, intColumn, strStartTime, strEndTime)
+                            tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intColumn).Controls.Add(tblStaffCell)
                         Else
                             tblRoster.Rows(tblRoster.Rows.Count - 1).Cells.Add(New System.Web.UI.HtmlControls.HtmlTableCell)
-                            tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intRows).Align = "center"
-                            tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intRows).VAlign = "top"
-                            tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intRows).NoWrap = True
-                            tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intRows).Visible = True
-                            tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intRows).BgColor = "#CCCCCC"
+                            tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intColumn).Align = "center"
+                            tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intColumn).VAlign = "top"
+                            tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intColumn).NoWrap = True
+                            tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intColumn).Visible = True
+                            tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intColumn).BgColor = "#CCCCCC"
                         End If
                     Else
                         tblRoster.Rows(tblRoster.Rows.Count - 1).Cells.Add(New System.Web.UI.HtmlControls.HtmlTableCell)
-                        tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intRows).Align = "center"
-                        tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intRows).VAlign = "middle"
-                        tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intRows).Visible = True
-                        tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intRows).BgColor = "#DDDDDD"
+                        tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intColumn).Align = "center"
+                        tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intColumn).VAlign = "middle"
+                        tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intColumn).Visible = True
+                        tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intColumn).BgColor = "#DDDDDD"
 
                         ' The holiday title is written only in the first shift row; later
                         ' shift rows get the same shaded cell without text.
-                        If intWeekcount = 0 Then
+                        If intShiftRow = 0 Then
                             Dim lblHoliday As New Label
                             lblHoliday.CssClass = "heading4"
                             lblHoliday.Text = strHoliday
                             lblHoliday.Attributes("style") = "color:#0D679B"
-                            tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intRows).Controls.Add(lblHoliday)
+                            tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intColumn).Controls.Add(lblHoliday)
                         End If
                     End If
 
                     If IsNumeric(hdnViewType.Value) Then
                         If CInt(hdnViewType.Value) = 1 Then 'Weekdays
                             If intWeekDay = 6 Or intWeekDay = 7 Then
-                                tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intRows).Visible = False
+                                tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intColumn).Visible = False
                             End If
                         ElseIf CInt(hdnViewType.Value) = 2 Then 'Weekends
                             If intWeekDay = 1 Or intWeekDay = 2 Or intWeekDay = 3 Or intWeekDay = 4 Or intWeekDay = 5 Then
-                                tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intRows).Visible = False
+                                tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(intColumn).Visible = False
                             End If
                         End If
                     End If
@@ -732,23 +732,23 @@ Public Class Roster
     Function GetStaffName(ByVal ShiftID As Integer, ByVal DayID As Integer, ByVal MaxStaffReq As Integer, ByVal CoordinatorShift As Boolean, ByVal StaffTable As System.Web.UI.HtmlControls.HtmlTable, ByVal RosterColumnID As Integer, ByVal StartTime As String, ByVal EndTime As String) As System.Web.UI.HtmlControls.HtmlTable
 
         Dim blnHasCoordinator As Boolean
-        Dim dtCellToCheck As DateTime
+        Dim dtCellEndDate As DateTime
         Dim dtCurrentDate As DateTime = Date.Now
         Dim dtCellStartDate As DateTime
 
         'Get Roster Start Date
-        dtCellToCheck = objDateFormat.CorrectFormat(hdnSDate.Value)
-        dtCellToCheck = dtCellToCheck.AddDays((intPageNum - 1) * 7)
+        dtCellEndDate = objDateFormat.CorrectFormat(hdnSDate.Value)
+        dtCellEndDate = dtCellEndDate.AddDays((intPageNum - 1) * 7)
         ' End moment of this cell: page start plus the column offset, with the shift's end
         ' time appended and parsed back as a DateTime in the server's culture. For page 2,
         ' column 3 that is the roster start plus 9 days.
-        dtCellToCheck = CStr(dtCellToCheck.AddDays(RosterColumnID - 1) & " " & EndTime)
+        dtCellEndDate = dtCellEndDate.AddDays(RosterColumnID - 1) & " " & EndTime
 
         'Get Start Date
         dtCellStartDate = objDateFormat.CorrectFormat(hdnSDate.Value)
         dtCellStartDate = dtCellStartDate.AddDays((intPageNum - 1) * 7)
         ' Start moment, built the same way; it is used only for the availability check.
-        dtCellStartDate = CStr(dtCellStartDate.AddDays(RosterColumnID - 1) & " " & StartTime)
+        dtCellStartDate = dtCellStartDate.AddDays(RosterColumnID - 1) & " " & StartTime
 
 
         strSQL = "Select DISTINCT pkStaffID, EmployeeID, FirstName, LastName, IsCoordinator, AccessLevel, FTE, Casual, SlotNo From tbl_VERSRosterShift" & _
@@ -775,7 +775,7 @@ Public Class Roster
         End If
 
         Dim intSlotNo As Integer
-        Dim header As System.Web.UI.HtmlControls.HtmlInputHidden
+        Dim hdnStaff As System.Web.UI.HtmlControls.HtmlInputHidden
         Dim trashimg As System.Web.UI.HtmlControls.HtmlImage
         Dim cellLink As System.Web.UI.WebControls.HyperLink
         Dim userimg As System.Web.UI.HtmlControls.HtmlImage
@@ -807,12 +807,12 @@ Public Class Roster
                 End If
 
                 intSlotNo = CInt(ds.Tables(0).Rows(intRows)("SlotNo"))
-                'Set a Header
-                header = New System.Web.UI.HtmlControls.HtmlInputHidden
-                header.Value = ds.Tables(0).Rows(intRows)("pkStaffID")
+                'Set a hidden staff field
+                hdnStaff = New System.Web.UI.HtmlControls.HtmlInputHidden
+                hdnStaff.Value = ds.Tables(0).Rows(intRows)("pkStaffID")
                 ' Keyed by staff, shift, weekday and slot; the trash image and delete call use
                 ' the same four values.
-                header.ID = "hdnStaffID" & header.Value & "_" & ShiftID & "_" & DayID & "_" & intSlotNo
+                hdnStaff.ID = "hdnStaffID" & hdnStaff.Value & "_" & ShiftID & "_" & DayID & "_" & intSlotNo
 
                 'Create a Label
                 Dim lblStaff As New Label
@@ -861,7 +861,7 @@ Public Class Roster
 
                     'Add the Lock or Plus button (for reassigning staff)
 
-                    If DateDiff("n", dtCellToCheck, dtCurrentDate) <= 0 Then
+                    If DateDiff("n", dtCellEndDate, dtCurrentDate) <= 0 Then
                         ' The add link needs room left (fewer than MaxStaffReq listed), an
                         ' administrator and no single-staff view.
                         If intCount < MaxStaffReq Then
@@ -910,7 +910,7 @@ Public Class Roster
                     StaffTable.Rows(StaffTable.Rows.Count - 1).Cells(0).Height = "100%"
                 End If
                 StaffTable.Rows(StaffTable.Rows.Count - 1).Cells(0).Controls.Add(lblStaff)
-                StaffTable.Rows(StaffTable.Rows.Count - 1).Cells(0).Controls.Add(header)
+                StaffTable.Rows(StaffTable.Rows.Count - 1).Cells(0).Controls.Add(hdnStaff)
 
                 ' For the Trash Icon
                 StaffTable.Rows(StaffTable.Rows.Count - 1).Cells.Add(New System.Web.UI.HtmlControls.HtmlTableCell)
@@ -919,11 +919,11 @@ Public Class Roster
                 StaffTable.Rows(StaffTable.Rows.Count - 1).Cells(1).Width = "25"
 
                 ' Delete links appear only for administrators, and only until the shift ends.
-                If DateDiff("n", dtCellToCheck, dtCurrentDate) <= 0 Then
+                If DateDiff("n", dtCellEndDate, dtCurrentDate) <= 0 Then
                     If blnAdmin = True Then
                         ' Create Image Link
                         trashimg = New System.Web.UI.HtmlControls.HtmlImage
-                        trashimg.ID = "imgTrash" & header.Value & "_" & ShiftID & "_" & DayID & "_" & intSlotNo
+                        trashimg.ID = "imgTrash" & hdnStaff.Value & "_" & ShiftID & "_" & DayID & "_" & intSlotNo
                         trashimg.Align = "absmiddle"
                         trashimg.Src = "images/trash1.gif"
                         trashimg.Attributes("hspace") = "3"
@@ -932,7 +932,7 @@ Public Class Roster
                         trashimg.Attributes("style") = "cursor:hand"
 
                         cellLink = New System.Web.UI.WebControls.HyperLink
-                        cellLink.NavigateUrl = "javascript:CmdDeleteStaffShift(" & header.Value & ", " & ShiftID & ", " & DayID & ", " & intSlotNo & ");"
+                        cellLink.NavigateUrl = "javascript:CmdDeleteStaffShift(" & hdnStaff.Value & ", " & ShiftID & ", " & DayID & ", " & intSlotNo & ");"
                         cellLink.Controls.Add(trashimg)
                         StaffTable.Rows(StaffTable.Rows.Count - 1).Cells(1).Controls.Add(cellLink)
                     End If
@@ -948,7 +948,7 @@ Public Class Roster
             StaffTable.Rows(StaffTable.Rows.Count - 1).Cells(0).ColSpan = "2"
 
             'Add the Lock or Plus button (for reassigning staff)
-            If DateDiff("n", dtCellToCheck, dtCurrentDate) <= 0 Then
+            If DateDiff("n", dtCellEndDate, dtCurrentDate) <= 0 Then
                 ' Non-administrators see nothing on an empty cell that has not ended.
                 If blnAdmin = True Then
                     ' When a single-staff view is open the query above is narrowed to
@@ -972,7 +972,7 @@ Public Class Roster
                         StaffTable.Rows(StaffTable.Rows.Count - 1).Cells(0).Controls.Add(lblMax)
                         tblRoster.Rows(tblRoster.Rows.Count - 1).Cells(RosterColumnID).BgColor = "#EEEEEE"
                     ElseIf IsNumeric(hdnRStaffID.Value) Then
-                        If StaffAvailability(dtCellStartDate, dtCellToCheck) Then
+                        If StaffAvailability(dtCellStartDate, dtCellEndDate) Then
                             userimg = New System.Web.UI.HtmlControls.HtmlImage
                             userimg.Align = "absmiddle"
                             userimg.Attributes("hspace") = "0"
@@ -1056,8 +1056,7 @@ Public Class Roster
                 " And WeekNum = " & intPageNum
 
         Dim ds As DataSet = SqlHelper.ExecuteDataset(strConnect, CommandType.Text, strSQL)
-        Dim intCount As Integer = ds.Tables(0).Rows.Count
-        Return intCount
+        Return ds.Tables(0).Rows.Count
     End Function
 
     ''' <summary>

@@ -68,7 +68,7 @@ Public Class SystemRosters
         'Check security, if not approved redirect.
         If IsNothing(Session("ERS_USER")) Then
             Response.Redirect("denied.aspx?ErrorID=1001")
-        ElseIf Session("ERS_USER").UserType = 1 Or Session("ERS_USER").UserType = 2 Then
+        ElseIf Session("ERS_USER").UserType = UserType.Admin Or Session("ERS_USER").UserType = UserType.SuperUser Then
             blnAdmin = True
         End If
         ' Hands the session's user to the check that Setup_Locations asks.
@@ -176,7 +176,7 @@ Public Class SystemRosters
 
       Dim objParams(5) As SqlParameter
 
-        If IsNumeric(CStr(hdnLocationID.Value)) = True Then
+        If IsNumeric(hdnLocationID.Value) = True Then
 
              sWhereLocation = " Where fkLocationID = " & CType(hdnLocationID.Value, Integer).ToString()
 
@@ -219,14 +219,14 @@ Public Class SystemRosters
 
       Dim strColNumbers(5) As String
       Dim strArrows(5) As String
-      Dim intDirection As Integer
+      Dim intColumnSortBy As Integer
       Dim i As Integer
 
       For i = 1 To 5
 
          If i = Abs(SortBy) Then
 
-            intDirection = SortBy * -1
+            intColumnSortBy = SortBy * -1
 
             If SortBy < 1 Then
                strArrows(i) = "<img src=""images/descending.gif"">"
@@ -236,12 +236,12 @@ Public Class SystemRosters
 
 
          Else
-            intDirection = i
+            intColumnSortBy = i
             strArrows(i) = ""
          End If
 
 
-         strColNumbers(i) = intDirection
+         strColNumbers(i) = intColumnSortBy
 
       Next
 
@@ -289,7 +289,7 @@ Public Class SystemRosters
         objDateFormat.Region = intRegion
 
         objArgs.Item.Attributes("style") = "cursor:default"
-            objArgs.Item.Attributes("onclick") = "CmdRecordClick(this);CmdViewRoster('" & CType(drView("pkRosterID").ToString(), String) & "');"
+            objArgs.Item.Attributes("onclick") = "CmdRecordClick(this);CmdViewRoster('" & drView("pkRosterID").ToString() & "');"
         objArgs.Item.Attributes("title") = "Click To View Roster"
 
             If Not IsDBNull(drView("Archive")) Then
@@ -300,11 +300,11 @@ Public Class SystemRosters
             End If
 
             imgEdit.Attributes("style") = "cursor:'hand'"
-            imgEdit.Attributes("onclick") = "CmdEditRoster('" & CType(drView("pkRosterID").ToString(), String) & "');"
+            imgEdit.Attributes("onclick") = "CmdEditRoster('" & drView("pkRosterID").ToString() & "');"
             imgEdit.Attributes("title") = "Click To Edit Roster"
 
-        lblRosterID.Text = CType(drView("pkRosterID").ToString(), String)
-        lblLocation.Text = CType(drView("LocationName").ToString(), String)
+        lblRosterID.Text = drView("pkRosterID").ToString()
+        lblLocation.Text = drView("LocationName").ToString()
 
         If Not IsDBNull(drView("RosterName")) Then lblRosterName.Text = CStr(drView("RosterName"))
         If Not IsDBNull(drView("StartDate")) Then lblStartDate.Text = objDateFormat.DisplayShortFormat(CDate(drView("StartDate")))
@@ -344,7 +344,7 @@ Public Class SystemRosters
 
             selLocation.Items.Add(New ListItem(strName, CType(dr.Item("pkLocationID"), String)))
 
-            If IsNumeric(CStr(hdnLocationID.Value)) = True Then
+            If IsNumeric(hdnLocationID.Value) = True Then
 
                 If CType(hdnLocationID.Value, Integer) = CType(dr.Item("pkLocationID"), Integer) Then
 

@@ -73,7 +73,7 @@ Public Class wsRosterValidation
     End Function
 
     <WebMethod()> Public Function ValidateCompletedHours(ByVal RosterID As Integer, ByVal TotalWeeks As Integer) As XmlDocument
-        Dim i, x, k, d As Integer
+        Dim intWeekDay, intWeekNum, k, d As Integer
         Dim nCount As Integer = 0
         Dim blnFound As Boolean
         Dim sqlParam(0) As SqlParameter
@@ -82,12 +82,12 @@ Public Class wsRosterValidation
         Dim xmlData As XmlDocument = New XmlDocument
         Dim arrstaff As New Collection
 
-        For x = 1 To TotalWeeks
-            For i = 1 To 5
+        For intWeekNum = 1 To TotalWeeks
+            For intWeekDay = 1 To 5
                 ReDim sqlParam(2)
                 sqlParam(0) = New SqlParameter("@RosterID", RosterID)
-                sqlParam(1) = New SqlParameter("@WeekNum", x)
-                sqlParam(2) = New SqlParameter("@WeekDay", i)
+                sqlParam(1) = New SqlParameter("@WeekNum", intWeekNum)
+                sqlParam(2) = New SqlParameter("@WeekDay", intWeekDay)
 
                 dsStaff = SqlHelper.ExecuteDataset(strConnect, CommandType.StoredProcedure, "sp_CheckStaffHoursCompleted", sqlParam)
                 For k = 0 To dsStaff.Tables(0).Rows.Count - 1
@@ -108,7 +108,7 @@ Public Class wsRosterValidation
                                      "<pkStaffID>" & dsStaff.Tables(0).Rows(k)("pkStaffID") & "</pkStaffID>" & _
                                      "<FirstName>" & System.Security.SecurityElement.Escape(dsStaff.Tables(0).Rows(k)("FirstName")) & "</FirstName>" & _
                                      "<LastName>" & System.Security.SecurityElement.Escape(dsStaff.Tables(0).Rows(k)("LastName")) & "</LastName>" & _
-                                     "<WeekPeriod>(Week " & x & " - " & WeekdayName(i, False, FirstDayOfWeek.Monday) & ")</WeekPeriod>" & _
+                                     "<WeekPeriod>(Week " & intWeekNum & " - " & WeekdayName(intWeekDay, False, FirstDayOfWeek.Monday) & ")</WeekPeriod>" & _
                                      "<ErrorMessage>The following staff did not complete their required hours!</ErrorMessage>" & _
                                    "</Table>" & _
                                    "</HoursCompleted>"
@@ -149,7 +149,7 @@ Public Class wsRosterValidation
     End Function
 
     <WebMethod()> Public Function ValidateRoster(ByVal RosterID As Integer, ByVal TotalWeeks As Integer) As XmlDocument
-        Dim i, y, q, d As Integer
+        Dim i, intWeekNum, intWeekDay, d As Integer
         Dim blnFound As Boolean
         Dim nCount As Integer
         Dim sqlParam(0) As SqlParameter
@@ -179,12 +179,12 @@ Public Class wsRosterValidation
         nCount = 0
         arrstaff = New Collection
 
-        For y = 1 To TotalWeeks
-            For q = 1 To 7
+        For intWeekNum = 1 To TotalWeeks
+            For intWeekDay = 1 To 7
                 ReDim sqlParam(2)
                 sqlParam(0) = New SqlParameter("@RosterID", RosterID)
-                sqlParam(1) = New SqlParameter("@WeekNum", y)
-                sqlParam(2) = New SqlParameter("@WeekDay", q)
+                sqlParam(1) = New SqlParameter("@WeekNum", intWeekNum)
+                sqlParam(2) = New SqlParameter("@WeekDay", intWeekDay)
 
                 dsStaff = SqlHelper.ExecuteDataset(strConnect, CommandType.StoredProcedure, "sp_CheckStaffHoursCompleted", sqlParam)
                 For i = 0 To dsStaff.Tables(0).Rows.Count - 1
@@ -204,7 +204,7 @@ Public Class wsRosterValidation
                                                 "<pkStaffID>" & dsStaff.Tables(0).Rows(i)("pkStaffID") & "</pkStaffID>" & _
                                                 "<FirstName>" & System.Security.SecurityElement.Escape(dsStaff.Tables(0).Rows(i)("FirstName")) & "</FirstName>" & _
                                                 "<LastName>" & System.Security.SecurityElement.Escape(dsStaff.Tables(0).Rows(i)("LastName")) & "</LastName>" & _
-                                                "<WeekPeriod>(Week " & y & " - " & WeekdayName(q, False, FirstDayOfWeek.Monday) & ")</WeekPeriod>" & _
+                                                "<WeekPeriod>(Week " & intWeekNum & " - " & WeekdayName(intWeekDay, False, FirstDayOfWeek.Monday) & ")</WeekPeriod>" & _
                                                 "<ErrorMessage>The following staff did not complete their required hours!</ErrorMessage>" & _
                                                 "</Table></HoursCompleted>"
 
