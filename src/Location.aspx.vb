@@ -54,8 +54,8 @@ Public Class Location
         If IsNothing(Session("ERS_USER")) Then
             ' Response.Redirect ends the response, so nothing below runs for these users.
             Response.Redirect("denied.aspx?ErrorID=1001")
-        ElseIf Session("ERS_USER").UserType <> 1 And _
-        Session("ERS_USER").UserType <> 2 Then
+        ElseIf Session("ERS_USER").UserType <> UserType.Admin And _
+        Session("ERS_USER").UserType <> UserType.SuperUser Then
             Response.Redirect("denied.aspx")
         End If
 
@@ -181,7 +181,7 @@ Public Class Location
         Next
 
         'Reset the archive flag on the page
-        hdnArchive.Value = CInt(0)
+        hdnArchive.Value = 0
 
     End Function
 
@@ -274,7 +274,7 @@ Public Class Location
             Dim lblStreet As Label = CType(objArgs.Item.FindControl("lblStreet"), Label)
             Dim lblSuburb As Label = CType(objArgs.Item.FindControl("lblSuburb"), Label)
             Dim lblPhone As Label = CType(objArgs.Item.FindControl("lblPhone"), Label)
-            Dim lblLocationID As HtmlInputHidden = CType(objArgs.Item.FindControl("hdnLocationID"), HtmlInputHidden)
+            Dim hdnLocationID As HtmlInputHidden = CType(objArgs.Item.FindControl("hdnLocationID"), HtmlInputHidden)
             Dim chkArchive As CheckBox = CType(objArgs.Item.FindControl("chkArchive"), CheckBox)
 
             objArgs.Item.Attributes("style") = "cursor:default"
@@ -291,7 +291,7 @@ Public Class Location
                     chkArchive.Checked = True
                 End If
             End If
-            lblLocationID.Value = drvLocation("pkLocationID").ToString()
+            hdnLocationID.Value = drvLocation("pkLocationID").ToString()
             ' Encoded so stored text is shown as text, not markup.
             lblLocation.Text = Server.HtmlEncode(drvLocation("LocationName").ToString())
             If IsDBNull(drvLocation("Address1")) = False Then

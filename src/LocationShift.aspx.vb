@@ -114,14 +114,14 @@ Public Class LocationShift
         dgLocationShift.DataSource = dsLocationShift.Tables(0).DefaultView
         dgLocationShift.DataBind()
 
-        Dim ArColName(6) As String
+        Dim ArColSortBy(6) As String
         Dim ArColImg(6) As String
         Dim I As Integer
-        Dim intSortBy As Integer
+        Dim intColSortBy As Integer
         For I = 1 To 6 ' Set up column headers
             If I = Math.Abs(SortBy) Then
                 ' Set the column to have image and for reverse sort
-                intSortBy = SortBy * -1
+                intColSortBy = SortBy * -1
 
                 If SortBy < 1 Then
                     ArColImg(I) = "<img src=""images/descending.gif"">"
@@ -129,11 +129,11 @@ Public Class LocationShift
                     ArColImg(I) = "<img src=""images/ascending.gif"">"
                 End If
             Else
-                intSortBy = I
+                intColSortBy = I
                 ArColImg(I) = ""
             End If
 
-            ArColName(I) = CStr(intSortBy)
+            ArColSortBy(I) = CStr(intColSortBy)
         Next
 
         ' Set the Header Text and onClick event
@@ -147,7 +147,7 @@ Public Class LocationShift
         For I = 1 To 6 ' Make the header text into a link
             With dgLocationShift.Columns.Item(I - 1)
                 .HeaderText = "<a " & _
-                            " href=""javascript:CmdSort(" & ArColName(I) & ");""" & _
+                            " href=""javascript:CmdSort(" & ArColSortBy(I) & ");""" & _
                             " class=" & """" & "bold1" & """" & _
                             " style=" & """" & "text-decoration:none" & """" & _
                             "title=" & """" & "Click to sort" & """" & ">" & _

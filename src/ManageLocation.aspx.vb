@@ -38,7 +38,7 @@ Public Class ManageLocation
 
             Response.Redirect("denied.aspx?ErrorID=1001")
 
-        ElseIf (Not (Session("ERS_USER").UserType = 1)) And (Not (Session("ERS_USER").UserType = 2)) Then
+        ElseIf (Not (Session("ERS_USER").UserType = UserType.Admin)) And (Not (Session("ERS_USER").UserType = UserType.SuperUser)) Then
             Response.Redirect("denied.aspx")
 
         End If
@@ -204,15 +204,15 @@ Public Class ManageLocation
         plcWeekDays.Controls.Add(objTable)
     End Function
 
- Function AddDayTableCell(ByVal TableName As System.Web.UI.HtmlControls.HtmlTable, ByVal intCellID As Integer, _
+ Function AddDayTableCell(ByVal objTable As System.Web.UI.HtmlControls.HtmlTable, ByVal intCellID As Integer, _
                 ByVal objCheckBox As System.Web.UI.WebControls.CheckBox)
 
         ' The cell always goes on the last row, and intCellID must equal the number of cells that
         ' row already had.
-        TableName.Rows(TableName.Rows.Count - 1).Cells.Add(New System.Web.UI.HtmlControls.HtmlTableCell)
-        TableName.Rows(TableName.Rows.Count - 1).Cells(intCellID).Align = "left"
-        TableName.Rows(TableName.Rows.Count - 1).Cells(intCellID).VAlign = "middle"
-        TableName.Rows(TableName.Rows.Count - 1).Cells(intCellID).Controls.Add(objCheckBox)
+        objTable.Rows(objTable.Rows.Count - 1).Cells.Add(New System.Web.UI.HtmlControls.HtmlTableCell)
+        objTable.Rows(objTable.Rows.Count - 1).Cells(intCellID).Align = "left"
+        objTable.Rows(objTable.Rows.Count - 1).Cells(intCellID).VAlign = "middle"
+        objTable.Rows(objTable.Rows.Count - 1).Cells(intCellID).Controls.Add(objCheckBox)
 
 
   End Function

@@ -78,16 +78,13 @@ Partial Public Class TimeBoxes
     ''' meaningful time. 
     ''' </remarks>
     Private Function BuildTime() As DateTime
-        Dim dTemp As DateTime
 
         ' Example: "9", "30" and "PM" give "1/1/1900 9:30 PM", which is 21:30 on 1 January
         ' 1900. Text that does not parse as a time makes CType throw InvalidCastException.
-        dTemp = CType("1/1/1900 " & _
+        Return CType("1/1/1900 " & _
                             txtHH.Text & ":" + _
                             txtMM.Text + " " + _
                             dropAP.SelectedValue, DateTime)
-
-        Return dTemp
 
     End Function
 
