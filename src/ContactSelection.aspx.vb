@@ -112,12 +112,12 @@ Public Class ContactSelection
         Dim i As Integer, ds As DataSet
         Dim RalvibexObj As New RalvibexEmployeeData.EmployeeData
         ds = RalvibexObj.SelectSQl(strSQL)
-        Dim vContact As String
+        Dim strDisplayName As String
         For i = 0 To ds.Tables(0).Rows.Count - 1
-            ' When DisplayName is null, vContact keeps the text from the previous row, or Nothing
+            ' When DisplayName is null, strDisplayName keeps the text from the previous row, or Nothing
             ' on the first row.
-            If Not IsDBNull(ds.Tables(0).Rows(i)("DisplayName")) Then vContact = ds.Tables(0).Rows(i)("DisplayName")
-            selContacts.Items.Add(New ListItem(vContact, ds.Tables(0).Rows(i)("ContactID")))
+            If Not IsDBNull(ds.Tables(0).Rows(i)("DisplayName")) Then strDisplayName = ds.Tables(0).Rows(i)("DisplayName")
+            selContacts.Items.Add(New ListItem(strDisplayName, ds.Tables(0).Rows(i)("ContactID")))
         Next
         ds = Nothing
     End Function

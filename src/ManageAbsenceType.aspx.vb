@@ -41,9 +41,9 @@ Public Class ManageAbsenceType
         Else
             ' Type 2 users may view the page but not save; any type other than 1 or 2 is sent
             ' away.
-            If Session("ERS_USER").UserType = 2 Then
+            If Session("ERS_USER").UserType = UserType.SuperUser Then
                 btnUpdate.Disabled = True
-            ElseIf Not Session("ERS_USER").UserType = 1 Then
+            ElseIf Not Session("ERS_USER").UserType = UserType.Admin Then
                 Response.Redirect("denied.aspx")
             End If
         End If
@@ -67,7 +67,7 @@ Public Class ManageAbsenceType
         Else
             ' Type 2 users are checked again here because a disabled button alone does not stop a
             ' post.
-            If Not Session("ERS_USER").UserType = 2 Then
+            If Not Session("ERS_USER").UserType = UserType.SuperUser Then
                 ' A hidden flag of "1" makes the post a delete of hdnAbsenceID instead of a save.
                 If hdnDelete.Value = "1" Then
                     Delete_AbsenceType()

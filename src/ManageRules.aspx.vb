@@ -36,10 +36,10 @@ Public Class ManageRules
         If IsNothing(Session("ERS_USER")) Then
             Response.Redirect("denied.aspx?ErrorID=1001")
         Else
-            If Session("ERS_USER").UserType = 2 Then
+            If Session("ERS_USER").UserType = UserType.SuperUser Then
                 btnUpdate.Disabled = True
             Else
-                If Session("ERS_USER").UserType <> 1 Then 'For Admin
+                If Session("ERS_USER").UserType <> UserType.Admin Then 'For Admin
                     Response.Redirect("denied.aspx")
                 End If
             End If
@@ -59,7 +59,7 @@ Public Class ManageRules
         Else
             ' A disabled button only affects the browser, so this check is what stops UserType 2
             ' from saving on postback.
-            If Session("ERS_USER").UserType = 1 Then
+            If Session("ERS_USER").UserType = UserType.Admin Then
                 SaveRuleDetails()
             End If
             ' Every postback ends here, and the URL carries no RuleID, so the reloaded page shows
@@ -83,7 +83,7 @@ Public Class ManageRules
     End Function
     Function SaveRuleDetails()
         ' Bound 3 gives four slots, 0 to 3, one for each parameter.
-        Dim strPrmArray(3) As SqlClient.SqlParameter
+        Dim prmArray(3) As SqlClient.SqlParameter
 
         Dim objDateFormat As DateFormat = New DateFormat
         objDateFormat.Region = CInt(ConfigurationSettings.AppSettings("Region"))
@@ -91,20 +91,20 @@ Public Class ManageRules
         ' Only an existing rule is updated. With no ID, the postback changes nothing and no row is
         ' inserted.
         If IsNumeric(hdnRuleID.Value) Then
-            strPrmArray(0) = New SqlClient.SqlParameter("@RuleName", SqlDbType.VarChar, 255, "RuleName")
-            strPrmArray(0).Value = txtRuleName.Value
+            prmArray(0) = New SqlClient.SqlParameter("@RuleName", SqlDbType.VarChar, 255, "RuleName")
+            prmArray(0).Value = txtRuleName.Value
 
-            strPrmArray(1) = New SqlClient.SqlParameter("@RuleValue", SqlDbType.VarChar, 255, "RuleValue")
-            strPrmArray(1).Value = txtRuleValue.Value
+            prmArray(1) = New SqlClient.SqlParameter("@RuleValue", SqlDbType.VarChar, 255, "RuleValue")
+            prmArray(1).Value = txtRuleValue.Value
 
-            strPrmArray(2) = New SqlClient.SqlParameter("@LastUpdated", SqlDbType.DateTime, 8, "LastUpdated")
-            strPrmArray(2).Value = objDateFormat.CorrectFormat(Date.Now)
+            prmArray(2) = New SqlClient.SqlParameter("@LastUpdated", SqlDbType.DateTime, 8, "LastUpdated")
+            prmArray(2).Value = objDateFormat.CorrectFormat(Date.Now)
 
-            strPrmArray(3) = New SqlClient.SqlParameter("@RuleID", hdnRuleID.Value)
+            prmArray(3) = New SqlClient.SqlParameter("@RuleID", hdnRuleID.Value)
             strSQL = "Update tbl_VERSRules Set RuleName = @RuleName, " & _
                      "RuleValue = @RuleValue, " & _
                      "LastUpdated = @LastUpdated Where pkRuleID = @RuleID"
-            Dim intResult As Integer = SqlHelper.ExecuteNonQuery(strConnect, CommandType.Text, strSQL, strPrmArray)
+            Dim intResult As Integer = SqlHelper.ExecuteNonQuery(strConnect, CommandType.Text, strSQL, prmArray)
         End If
     End Function
     Function Display_All_Rules()

@@ -57,9 +57,9 @@ Public Class ManageStaff
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         If IsNothing(Session("ERS_USER")) Then
             Response.Redirect("denied.aspx?ErrorID=1001")
-        ElseIf Not CInt(Session("ERS_USER").UserType) = 1 And Not CInt(Session("ERS_USER").UserType) = 2 Then
+        ElseIf Not CInt(Session("ERS_USER").UserType) = UserType.Admin And Not CInt(Session("ERS_USER").UserType) = UserType.SuperUser Then
             intReadOnly = 1
-            CType(btnAdd, HtmlControls.HtmlInputButton).Disabled = True
+            btnAdd.Disabled = True
 
 
         End If

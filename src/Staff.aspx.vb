@@ -75,7 +75,7 @@ Public Class Staff
         ' Show_Staff_ByPage, which both depend on it.
         If IsNothing(Session.Item("ERS_USER")) Then
             Response.Redirect("denied.aspx?ErrorID=1001")
-        ElseIf Session.Item("ERS_USER").UserType = 1 Or Session.Item("ERS_USER").UserType = 2 Then
+        ElseIf Session.Item("ERS_USER").UserType = UserType.Admin Or Session.Item("ERS_USER").UserType = UserType.SuperUser Then
             blnAdmin = True
         End If
 
@@ -141,22 +141,22 @@ Public Class Staff
     End Sub
     Function ArchiveRecords()
         Dim i As Integer = 0
-        Dim strCheck As CheckBox
-        Dim strStaffID As HtmlInputHidden
+        Dim chkArchive As CheckBox
+        Dim hdnStaffID As HtmlInputHidden
         Dim dtgItem As DataGridItem
         Dim intAffected As Integer
 
         ' i follows the For Each position so Items(i) is the current row. Every row is written, so
         ' an unchecked row is set back to Archive = 0.
         For Each dtgItem In dgStaff.Items
-            strCheck = dgStaff.Items(i).FindControl("chkArchive")
-            strStaffID = dgStaff.Items(i).FindControl("hdnStaffID")
-            If strCheck.Checked Then
+            chkArchive = dgStaff.Items(i).FindControl("chkArchive")
+            hdnStaffID = dgStaff.Items(i).FindControl("hdnStaffID")
+            If chkArchive.Checked Then
                 strSQL = "Update tbl_VERSStaffMember Set Archive = 1" & _
-                         "Where pkStaffID = " & CType(strStaffID.Value, Integer)
+                         "Where pkStaffID = " & CType(hdnStaffID.Value, Integer)
             Else
                 strSQL = "Update tbl_VERSStaffMember Set Archive = 0" & _
-                         "Where pkStaffID = " & CType(strStaffID.Value, Integer)
+                         "Where pkStaffID = " & CType(hdnStaffID.Value, Integer)
             End If
 
             intAffected = SqlHelper.ExecuteNonQuery(strConnect, CommandType.Text, strSQL)
@@ -256,7 +256,7 @@ Public Class Staff
     Sub Bound_Staff(ByVal objSender As Object, ByVal objArgs As DataGridItemEventArgs)
         ' Header, footer and pager items carry no data row and are skipped.
         If objArgs.Item.ItemType = ListItemType.Item Or objArgs.Item.ItemType = ListItemType.AlternatingItem Then
-            Dim titleDataTable As DataRowView = CType(objArgs.Item.DataItem, DataRowView)
+            Dim drv As DataRowView = CType(objArgs.Item.DataItem, DataRowView)
             Dim lblLevel As Label = objArgs.Item.FindControl("lblLevel")
             Dim lblFirstName As Label = objArgs.Item.FindControl("lblFirstName")
             Dim lblLastName As Label = objArgs.Item.FindControl("lblLastName")
@@ -265,37 +265,36 @@ Public Class Staff
             Dim imgCasual As HtmlImage = objArgs.Item.FindControl("imgCasual")
             Dim hdnStaffID As HtmlInputHidden = objArgs.Item.FindControl("hdnStaffID")
             Dim chkArchive As CheckBox = objArgs.Item.FindControl("chkArchive")
-            Dim fltOrdered As Boolean = False
 
 
             objArgs.Item.Attributes("style") = "cursor:default"
-            objArgs.Item.Attributes("onclick") = "CmdRecordClick(this);CmdEditStaff('" + titleDataTable("pkStaffID").ToString + "');"
+            objArgs.Item.Attributes("onclick") = "CmdRecordClick(this);CmdEditStaff('" + drv("pkStaffID").ToString + "');"
             objArgs.Item.Attributes("title") = "Click To Edit Staff"
 
-            lblFirstName.Text = Server.HtmlEncode(titleDataTable("FirstName").ToString)
-            lblLastName.Text = Server.HtmlEncode(titleDataTable("LastName").ToString)
-            hdnStaffID.Value = titleDataTable("pkStaffID").ToString
+            lblFirstName.Text = Server.HtmlEncode(drv("FirstName").ToString)
+            lblLastName.Text = Server.HtmlEncode(drv("LastName").ToString)
+            hdnStaffID.Value = drv("pkStaffID").ToString
             ' A null flag is treated as false, which leaves the checkbox clear and the default
             ' image.
-            If Not IsDBNull(titleDataTable("Archive")) Then
-                If titleDataTable("Archive") Then
+            If Not IsDBNull(drv("Archive")) Then
+                If drv("Archive") Then
                     ' Archived rows are highlighted and pre-checked, so they stay archived unless
                     ' the box is cleared.
                     objArgs.Item.Attributes("style") = "cursor:default;color:#FFFFFF;background-color:#007962"
                     chkArchive.Checked = True
                 End If
             End If
-            If Not IsDBNull(titleDataTable("AccessLevel")) Then lblLevel.Text = titleDataTable("AccessLevel")
-            If Not IsDBNull(titleDataTable("IsSupervisor")) Then
-                If titleDataTable("IsSupervisor") Then imgTeamLeader.Src = "images/true1.gif"
+            If Not IsDBNull(drv("AccessLevel")) Then lblLevel.Text = drv("AccessLevel")
+            If Not IsDBNull(drv("IsSupervisor")) Then
+                If drv("IsSupervisor") Then imgTeamLeader.Src = "images/true1.gif"
 
             End If
-            If Not IsDBNull(titleDataTable("IsCoordinator")) Then
-                If titleDataTable("IsCoordinator") Then imgCoordinator.Src = "images/true1.gif"
+            If Not IsDBNull(drv("IsCoordinator")) Then
+                If drv("IsCoordinator") Then imgCoordinator.Src = "images/true1.gif"
 
             End If
-            If Not IsDBNull(titleDataTable("Casual")) Then
-                If titleDataTable("Casual") Then imgCasual.Src = "images/true1.gif"
+            If Not IsDBNull(drv("Casual")) Then
+                If drv("Casual") Then imgCasual.Src = "images/true1.gif"
 
             End If
         End If

@@ -44,7 +44,7 @@ Public Class StaffAvailability
 
         If IsNothing(Session("ERS_USER")) Then
             Response.Redirect("denied.aspx?ErrorID=1001")
-        ElseIf CInt(Session("ERS_USER").UserType) <> 1 And CInt(Session("ERS_USER").UserType) <> 2 Then
+        ElseIf CInt(Session("ERS_USER").UserType) <> UserType.Admin And CInt(Session("ERS_USER").UserType) <> UserType.SuperUser Then
             Me.dgAvailability.Columns(3).Visible = False
             ' Nor may they delete or add a period, as ManageStaff disables Add for them.
             hdnDelete.Value = ""
@@ -90,7 +90,7 @@ Public Class StaffAvailability
     Function AddUnAvailabilityTime()
         Dim intOccurrence, intOccurences As Integer
         Dim dtmSDate, dtmEDate, dtmSDate_C, dtmEDate_C As Date
-        Dim intAbsenceTypeID, intRecordsAffected, intFrequency, intQuantity As Integer
+        Dim intAbsenceTypeID, intRecordsAffected As Integer
         Dim arParms(3) As SqlClient.SqlParameter
         Dim objDateFormat As New DateFormat
         objDateFormat.Region = intRegion
@@ -98,14 +98,14 @@ Public Class StaffAvailability
         dtmSDate = objDateFormat.CorrectFormat(hdnSDate.Value)
         dtmEDate = objDateFormat.CorrectFormat(hdnEDate.Value)
         intAbsenceTypeID = hdnReason.Value
-        Dim strInsert As String
+        Dim strFields As String
         Dim strFrequency As String = hdnRecurrence.Value
         intOccurences = hdnOccurrences.Value
 
-        strInsert = "(fkStaffID, fkAbsenceType, UnavailableStart, UnavailableEnd)"
+        strFields = "(fkStaffID, fkAbsenceType, UnavailableStart, UnavailableEnd)"
         Dim strValues As String = "(@fkStaffID, @fkAbsenceType, @UnavailableStart, @UnavailableEnd)"
 
-        strSQL = "Insert Into tbl_VERSStaffMemberAvailability " & strInsert & " Values " & strValues
+        strSQL = "Insert Into tbl_VERSStaffMemberAvailability " & strFields & " Values " & strValues
         If strFrequency <> "" Then
             Select Case strFrequency
                 Case "Weekly"
@@ -212,7 +212,7 @@ Public Class StaffAvailability
             Dim objDateFormat As New DateFormat
             objDateFormat.Region = intRegion
 
-            CType(objArgs.Item, WebControls.WebControl).Attributes("onclick") = "cmdRecordClick(this, " & drv.Row("pkAvailabilityID") & ");"
+            objArgs.Item.Attributes("onclick") = "cmdRecordClick(this, " & drv.Row("pkAvailabilityID") & ");"
 
             lblStartDate.Text = objDateFormat.DisplayFormat(drv("UnavailableStart"))
             lblEndDate.Text = objDateFormat.DisplayFormat(drv("UnavailableEnd"))

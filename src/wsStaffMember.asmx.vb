@@ -47,7 +47,6 @@ Public Class wsStaffMember
 #End Region
 
     <WebMethod()> Public Function GetAvailableStaff(ByVal FullName As String, ByVal RosterID As Integer, ByVal WeekNum As Integer, ByVal ShiftID As Integer, ByVal DayID As Integer, ByVal StartDate As String, ByVal EndDate As String, ByVal Casual As Integer) As DataSet
-        Dim ds As DataSet
         Dim dtFormat As DateFormat
 
         dtFormat = New DateFormat
@@ -70,22 +69,16 @@ Public Class wsStaffMember
         sqlParam(7) = New SqlParameter("@CoordinatorShift", False)
         sqlParam(8) = New SqlParameter("@Casual", blnCasual)
 
-        ds = SqlHelper.ExecuteDataset(strConnect, CommandType.StoredProcedure, "sp_GetAvailableStaffMembers", sqlParam)
-        Return ds
+        Return SqlHelper.ExecuteDataset(strConnect, CommandType.StoredProcedure, "sp_GetAvailableStaffMembers", sqlParam)
     End Function
 
     <WebMethod()> Public Function GetStaffMember() As DataSet
-        Dim ds As DataSet
-
-        ds = SqlHelper.ExecuteDataset(strConnect, CommandType.StoredProcedure, "sp_GetStaffMembers")
-        Return ds
+        Return SqlHelper.ExecuteDataset(strConnect, CommandType.StoredProcedure, "sp_GetStaffMembers")
     End Function
 
     <WebMethod()> Public Function GetStaffMemberByID(ByVal StaffID As Integer) As DataSet
-        Dim ds As DataSet
         strSQL = "Select * From tbl_VERSStaffMember Where pkStaffID = " & StaffID
-        ds = SqlHelper.ExecuteDataset(strConnect, CommandType.Text, strSQL)
-        Return ds
+        Return SqlHelper.ExecuteDataset(strConnect, CommandType.Text, strSQL)
     End Function
 
     <WebMethod()> Public Function AddStaffToRosterShift(ByVal RosterID As Integer, ByVal StaffID As Integer, ByVal ShiftID As Integer, _
@@ -132,7 +125,6 @@ Public Class wsStaffMember
     End Function
 
     <WebMethod()> Public Function CheckCurrentLeaveCount(ByVal StaffID As Integer, ByVal StartDate As String, ByVal EndDate As String) As DataSet
-        Dim ds As DataSet
         Dim dtformat As DateFormat = New DateFormat
         dtformat.Region = intRegion
 
@@ -142,18 +134,17 @@ Public Class wsStaffMember
         sqlParams(1) = New SqlParameter("@StartDateTime", dtformat.CorrectFormat(StartDate))
         sqlParams(2) = New SqlParameter("@EndDateTime", dtformat.CorrectFormat(EndDate))
 
-        ds = SqlHelper.ExecuteDataset(strConnect, CommandType.StoredProcedure, "sp_CurrentOnLeaveCount", sqlParams)
-        Return ds
+        Return SqlHelper.ExecuteDataset(strConnect, CommandType.StoredProcedure, "sp_CurrentOnLeaveCount", sqlParams)
     End Function
 
     <WebMethod()> Public Function AddRosterNotes(ByVal RosterID As Integer, ByVal WeekNum As Integer, _
                                                  ByVal WeekdayID As Integer, ByVal RosterNotes As String)
 
-        Dim Notes As RosterNotes = New RosterNotes
-        Notes.RosterID = RosterID
-        Notes.WeekdayID = WeekdayID
-        Notes.WeekNum = WeekNum
-        Notes.Notes = RosterNotes
-        Notes.SaveRosterNotes()
+        Dim objRosterNotes As RosterNotes = New RosterNotes
+        objRosterNotes.RosterID = RosterID
+        objRosterNotes.WeekdayID = WeekdayID
+        objRosterNotes.WeekNum = WeekNum
+        objRosterNotes.Notes = RosterNotes
+        objRosterNotes.SaveRosterNotes()
     End Function
 End Class
