@@ -118,18 +118,18 @@ Public Class ApplicationError
         objWebServiceSettings.ProxyDomain = System.Configuration.ConfigurationSettings.AppSettings("ProxyDomain")
 
         '-- Grab report object
-        Dim objException As New System.Collections.Hashtable
+        Dim objErrorLog As New System.Collections.Hashtable
         ' Replaces the empty Hashtable created above. The report store lives in application state
         ' under System_Errors, keyed by the ErrorID value.
-        objException = CType(Application("System_Errors"), System.Collections.Hashtable)
+        objErrorLog = CType(Application("System_Errors"), System.Collections.Hashtable)
 
         '-- Get report
         Dim objEvent As New EventLog
         ' The report object carries its own service and proxy settings, so they are copied from
         ' configuration each time it is sent.
         ' A report already sent, or lost with the store, leaves nothing to send.
-        If IsNothing(objException) OrElse IsNothing(objException(strKeyID)) Then Return objResult
-        objEvent = CType(objException(strKeyID), EventLog)
+        If IsNothing(objErrorLog) OrElse IsNothing(objErrorLog(strKeyID)) Then Return objResult
+        objEvent = CType(objErrorLog(strKeyID), EventLog)
         objEvent.URL = objWebServiceSettings.URL
         objEvent.Username = objWebServiceSettings.Username
         objEvent.Password = objWebServiceSettings.Password
@@ -214,12 +214,12 @@ Public Class ApplicationError
 
         '-- Clear Report from Application collection
         Application.Lock()
-        objException.Remove(strKeyID)
+        objErrorLog.Remove(strKeyID)
 
         '-- re-assign & unlock
         ' Removed and written back under the application lock. The entry is removed only after
         ' SendErrorReport returns, so a send that throws leaves the report in the store.
-        Application("System_Errors") = objException
+        Application("System_Errors") = objErrorLog
         Application.UnLock()
 
         '-- Return

@@ -7,13 +7,13 @@ Imports Microsoft.VisualBasic
 Public Class ClientUtils
 
 	''' <summary>
-	''' tmpPage is late-bound. Any failure, such as an object with no Response, is ignored, and the
+	''' objPage is late-bound. Any failure, such as an object with no Response, is ignored, and the
 	''' script closes the top-level browser window.
 	''' </summary>
-	Public Function CloseThisWindow(ByVal tmpPage)
+	Public Function CloseThisWindow(ByVal objPage)
 
 		Try
-			tmpPage.Response.Write("<script>top.window.close();</script>")
+			objPage.Response.Write("<script>top.window.close();</script>")
 		Catch
 		End Try
 

@@ -37,7 +37,7 @@ Public Class Contents
                 trReportButton.Visible = False      'So report menu item is invisible
             End If
             ' Only UserType 1 or 2 keeps admin rights.
-            If Not (Session("ERS_USER").UserType = 1 Or Session("ERS_USER").UserType = 2) Then
+            If Not (Session("ERS_USER").UserType = UserType.Admin Or Session("ERS_USER").UserType = UserType.SuperUser) Then
                 intAdmin = 0                        'User does not have admin rights
                 trLocationButton.Visible = False    'So maintenance menu items are invisible
             End If

@@ -67,10 +67,6 @@ Public Class Custom_Button_Bar
         Dim strCustomButtonBarXMLPath As String = (Left(strPath, InStrRev(strPath, "\")) & "CustomButtonBar.xml")
 
         Dim xmlDoc As New System.Xml.XmlDocument
-        objCustomButton = New CustomButton
-        imgCB = New System.Web.UI.WebControls.Image
-        ltButtonText = New System.Web.UI.WebControls.Literal
-        ltButtonCommand = New System.Web.UI.WebControls.Literal
 
         xmlDoc.Load(strCustomButtonBarXMLPath)
 

@@ -72,7 +72,7 @@ Public Class DateFormat
 	Public Function CorrectFormat(ByVal strFormDate As String) As String
 		Dim Index As Integer
 		Dim intSlashes As Integer = 1
-		Dim strDate(3), strTemp, strLetter As String
+		Dim strDate(3), strChar, strNewDate As String
 		Dim strOtherPart As String = ""
 		Dim strResult As String = ""
 
@@ -84,12 +84,12 @@ Public Class DateFormat
 		' "3/5/2024 10:15 AM" the parts are 3, 5 and 2024. From the space onward every character
 		' goes to strOtherPart, so it holds " 10:15 AM".
 		For Index = 1 To Len(strFormDate)
-			strTemp = Mid(strFormDate, Index, 1)
-			If IsNumeric(strTemp) And intSlashes < 4 Then
-				strDate(intSlashes) = strDate(intSlashes) + strTemp
+			strChar = Mid(strFormDate, Index, 1)
+			If IsNumeric(strChar) And intSlashes < 4 Then
+				strDate(intSlashes) = strDate(intSlashes) + strChar
 			Else
 				If intSlashes >= 3 Then
-					strOtherPart = strOtherPart & strTemp
+					strOtherPart = strOtherPart & strChar
 				End If
 				intSlashes = intSlashes + 1
 			End If
@@ -100,16 +100,16 @@ Public Class DateFormat
 		' region 2 and "2024-3-5 10:15 AM" otherwise.
 		Select Case _intRegionID		'Format as Date/Month/Year, Month/Date/Year, or Year/Month/Date by Region
 			Case 1	'USA Format = m/d/yyyy
-				strLetter = strDate(3) & "-" & strDate(1) & "-" & strDate(2)
+				strNewDate = strDate(3) & "-" & strDate(1) & "-" & strDate(2)
 
 			Case 2	'UK Format = d/m/yyyy
-				strLetter = strDate(3) & "-" & strDate(2) & "-" & strDate(1)
+				strNewDate = strDate(3) & "-" & strDate(2) & "-" & strDate(1)
 
 			Case Else	'Canada Format = m/d/yyyy
-				strLetter = strDate(3) & "-" & strDate(1) & "-" & strDate(2)
+				strNewDate = strDate(3) & "-" & strDate(1) & "-" & strDate(2)
 		End Select
 
-		strResult = Trim(strLetter & strOtherPart)
+		strResult = Trim(strNewDate & strOtherPart)
 
 		' Returns an empty string instead of raising an error when the rebuilt text does not parse
 		' as a date.

@@ -31,7 +31,7 @@ Public Class EventLog
 	Private _strServer As String = ""
 	Private _strBrowser As String = ""
 	Private _strOS As String = ""
-	Private _datDateRecorded As String = ""
+	Private _strDateRecorded As String = ""
 
 	Private strAppPath As String = ConfigurationSettings.AppSettings("ApplicationPath")
 	''' <summary>
@@ -178,10 +178,10 @@ Public Class EventLog
 
 	Public Property DateRecorded() As String
 		Get
-			Return _datDateRecorded
+			Return _strDateRecorded
 		End Get
 		Set(ByVal Value As String)
-			_datDateRecorded = Value
+			_strDateRecorded = Value
 		End Set
 	End Property
 

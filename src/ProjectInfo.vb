@@ -10,14 +10,14 @@ Public Class ProjectInfo
     'Return the Assembly Name
     Public ReadOnly Property AsmName() As String
         Get
-            Return Assembly.GetExecutingAssembly().GetName().Name.ToString()
+            Return Assembly.GetExecutingAssembly().GetName().Name
         End Get
     End Property
 
     'Return the Assembly Fully Qualified Name
     Public ReadOnly Property AsmFQName() As String
         Get
-            Return Assembly.GetExecutingAssembly().GetName().FullName.ToString()
+            Return Assembly.GetExecutingAssembly().GetName().FullName
         End Get
     End Property
 
@@ -32,13 +32,13 @@ Public Class ProjectInfo
     Public ReadOnly Property Copyright() As String
         Get
             Dim attr As Type
-            Dim cpny As AssemblyCopyrightAttribute
+            Dim cpyr As AssemblyCopyrightAttribute
 
             attr = GetType(AssemblyCopyrightAttribute)
             ' Index (0) throws when the assembly has no such attribute. Company, Description,
             ' Product and Title below behave the same way.
-            cpny = CType(Assembly.GetExecutingAssembly().GetCustomAttributes(attr, False)(0), AssemblyCopyrightAttribute)
-            Return cpny.Copyright
+            cpyr = CType(Assembly.GetExecutingAssembly().GetCustomAttributes(attr, False)(0), AssemblyCopyrightAttribute)
+            Return cpyr.Copyright
         End Get
     End Property
 

@@ -63,9 +63,9 @@ Public Class Report1
             .Name = Replace(Replace(Replace(.Name, "&", "&amp;"), "<", "&lt;"), ">", "&gt;")
             .Description = Replace(Replace(Replace(.Description, "&", "&amp;"), "<", "&lt;"), ">", "&gt;")
 
-            Dim strReportMenu As String
+            Dim strReportXml As String
 
-            strReportMenu = "<ReportDetails>" & _
+            strReportXml = "<ReportDetails>" & _
                 "<ReportID>" & .ID.ToString & "</ReportID>" & _
                 "<ReportName>" & .Name & "</ReportName>" & _
                 "<Description>" & .Description & "</Description>" & _
@@ -74,8 +74,8 @@ Public Class Report1
 
             ' Callers get SystemReport as the root, with one ReportDetails child holding ReportID,
             ' ReportName, Description and Report.
-            strReportMenu = "<SystemReport>" & strReportMenu & "</SystemReport>"
-            xmlDoc.LoadXml(strReportMenu)
+            strReportXml = "<SystemReport>" & strReportXml & "</SystemReport>"
+            xmlDoc.LoadXml(strReportXml)
 
             Return xmlDoc
         End With

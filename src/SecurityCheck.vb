@@ -90,9 +90,9 @@ Public Class SecurityCheck
 
             'cycle through the user types and return true if admin
             Select Case _intUserType
-                Case 1
+                Case SyraBex.UserType.Admin
                     blnFound = True
-                Case 2
+                Case SyraBex.UserType.SuperUser
                     blnFound = True
                 Case Else 'Not an administrator
             End Select
@@ -126,7 +126,7 @@ Public Class SecurityCheck
 
             'cycle through the user types and return true if admin
             Select Case _intUserType
-                Case 2
+                Case SyraBex.UserType.SuperUser
                     blnFound = True
                 Case Else 'Not an administrator
             End Select

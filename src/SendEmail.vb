@@ -110,18 +110,18 @@ Public Class SendEmail
 
     Public Function Get_ThisEmailSubject(ByVal EmailID As Integer) As String
         'Retrieves the subject paired to the EmailID of the template
-        Dim strBody As String
+        Dim strSubject As String
         strSQL = "Select EmailTitle From tbl_EmailTemplates Where EmailID = " & EmailID.ToString
 
         Dim ds As DataSet = SqlHelper.ExecuteDataset(strConnect, CommandType.Text, strSQL)
 
         If ds.Tables(0).Rows.Count > 0 Then
             If Not IsDBNull(ds.Tables(0).Rows(0).Item("EmailTitle")) Then
-                strBody = ds.Tables(0).Rows(0).Item("EmailTitle")
+                strSubject = ds.Tables(0).Rows(0).Item("EmailTitle")
             End If
         End If
 
-        Return strBody
+        Return strSubject
 
     End Function
 

@@ -242,15 +242,12 @@ Public Class UserDetails
         Dim blnExists As Boolean = False
         Dim strSQL As String = "SELECT * From tbl_VERSUsers Where UserID = " & _intUserID.ToString
 
-        Dim intRecIndex As Integer
         Dim DR As SqlDataReader
         DR = SqlHelper.ExecuteReader(strConnect, CommandType.Text, strSQL)
         Try
-            intRecIndex = 0
             ' Only the first matching row is read.
             If DR.Read Then
                 blnExists = True
-                intRecIndex = intRecIndex + 1
                 ' UserType has no null check, so a DBNull here throws a cast error before the
                 ' remaining fields are loaded.
                 _intUserType = DR("UserType")

@@ -52,12 +52,12 @@ Public Class ViewErrorReport
         If Not Page.IsPostBack Then
 
             Dim strReportID As String = Request.QueryString("ReportID")
-            Dim arrHash As New System.Collections.Hashtable
-            arrHash = Application("System_Errors")
+            Dim objErrorLog As New System.Collections.Hashtable
+            objErrorLog = Application("System_Errors")
             Dim ObjReport As New EventLog
 
             ' Without a report ID, or for one no longer stored, the report stays empty.
-            If Not IsNothing(arrHash) AndAlso Not IsNothing(strReportID) AndAlso arrHash.ContainsKey(strReportID) Then ObjReport = arrHash.Item(strReportID)
+            If Not IsNothing(objErrorLog) AndAlso Not IsNothing(strReportID) AndAlso objErrorLog.ContainsKey(strReportID) Then ObjReport = objErrorLog.Item(strReportID)
             strDateCreated = ObjReport.DateRecorded
             strCompanyName = ObjReport.CompanyName
             strCopyRight = ObjReport.CopyRight

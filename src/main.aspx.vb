@@ -29,7 +29,6 @@ Public Class main
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Dim blnLogin As Boolean = False         ' Verifies the user details are currently set
-        Dim intLocationID As Integer = 0
 
         ' Check we have a valid license key
         Dim oLicense As New ApplicationLicense

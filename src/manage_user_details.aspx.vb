@@ -63,17 +63,17 @@ Public Class manage_user_details
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         oUserDetails.UserID = 0
-        Dim strID As Integer
+        Dim intUserID As Integer
         Dim intUserType As Integer
         Dim strUserTitle As String
 
         If Not Me.Page.IsPostBack Then
-            strID = Request.QueryString("userid")
+            intUserID = Request.QueryString("userid")
             ' The details, password included, are loaded for administrators only.
-            If IsNumeric(strID) AndAlso oSecurityCheck.RunCheck AndAlso oSecurityCheck.IsAdministrator Then
+            If IsNumeric(intUserID) AndAlso oSecurityCheck.RunCheck AndAlso oSecurityCheck.IsAdministrator Then
                 strUserTitle = ""
                 intUserType = 0
-                oUserDetails.UserID = strID
+                oUserDetails.UserID = intUserID
                 If oUserDetails.SetUserDetails Then
                     If strUNPWDEncryption = "1" Then
                         oUserDetails.Username = oUtils.DecryptString(oUserDetails.Username)
@@ -130,46 +130,46 @@ Public Class manage_user_details
     End Sub
 
     Public Function Update_Click()
-        Dim strNewID As String
-        Dim strSQL2 As String
+        Dim strFields As String
+        Dim strValues As String
         Dim strSQL As String
         Dim intRowsAffected As Integer
-        Dim strID As Integer
-        Dim strNewUNPWD As String
-        Dim strNewUNPWD2 As String
+        Dim intUserID As Integer
+        Dim strNewUsername As String
+        Dim strNewPassword As String
         Dim colParams As New List(Of SqlClient.SqlParameter)
 
         ' encrypts the user password - otherwise - does nothing
-        strNewUNPWD = txtUsername.Text
-        strNewUNPWD2 = txtPassword.Text
+        strNewUsername = txtUsername.Text
+        strNewPassword = txtPassword.Text
         If strUNPWDEncryption = "1" Then
-            strNewUNPWD = oUtils.EncryptString(strNewUNPWD)
-            strNewUNPWD2 = oUtils.EncryptString(strNewUNPWD2)
+            strNewUsername = oUtils.EncryptString(strNewUsername)
+            strNewPassword = oUtils.EncryptString(strNewPassword)
         End If
 
-        strID = Request.Form("userid")
-        If IsNumeric(strID) Then
-            If strID = 0 Then
-                strNewID = "(UserType, Username, Password, Title, FirstName, LastName, JobTitle, Organization, Address, City, State, Zip, Country, HomePhone, WorkPhone, MobilePhone, Page, EmailAddress, Signature, Notes, LogonStatus, CanRunReports, CanRunAdminReports)"
-                strSQL2 = "(@UserType, @Username, @Password, @Title, @FirstName, @LastName, @JobTitle, @Organization, @Address, @City, @State, @Zip, @Country, @HomePhone, @WorkPhone, @MobilePhone, @Page, @EmailAddress, @Signature, @Notes, "
+        intUserID = Request.Form("userid")
+        If IsNumeric(intUserID) Then
+            If intUserID = 0 Then
+                strFields = "(UserType, Username, Password, Title, FirstName, LastName, JobTitle, Organization, Address, City, State, Zip, Country, HomePhone, WorkPhone, MobilePhone, Page, EmailAddress, Signature, Notes, LogonStatus, CanRunReports, CanRunAdminReports)"
+                strValues = "(@UserType, @Username, @Password, @Title, @FirstName, @LastName, @JobTitle, @Organization, @Address, @City, @State, @Zip, @Country, @HomePhone, @WorkPhone, @MobilePhone, @Page, @EmailAddress, @Signature, @Notes, "
                 If cbLog.Checked Then
-                    strSQL2 = strSQL2 & "1, "
+                    strValues = strValues & "1, "
                 Else
-                    strSQL2 = strSQL2 & "0, "
+                    strValues = strValues & "0, "
                 End If
                 If cbReports.Checked Then
-                    strSQL2 = strSQL2 & "1, "
+                    strValues = strValues & "1, "
                 Else
-                    strSQL2 = strSQL2 & "0, "
+                    strValues = strValues & "0, "
                 End If
                 If cbAdminReports.Checked Then
-                    strSQL2 = strSQL2 & "1"
+                    strValues = strValues & "1"
                 Else
-                    strSQL2 = strSQL2 & "0"
+                    strValues = strValues & "0"
                 End If
-                strSQL2 = strSQL2 & ")"
+                strValues = strValues & ")"
 
-                strSQL = "INSERT INTO tbl_VERSUsers " & strNewID & " VALUES " & strSQL2
+                strSQL = "INSERT INTO tbl_VERSUsers " & strFields & " VALUES " & strValues
             Else
                 strSQL = "UPDATE tbl_VERSUsers " & _
                 "Set UserType = @UserType, " & _
@@ -213,12 +213,12 @@ Public Class manage_user_details
                     strSQL = strSQL & "CanRunAdminReports = 0 "
                 End If
                 strSQL = strSQL & _
-                " WHERE UserID = " & strID.ToString
+                " WHERE UserID = " & intUserID.ToString
             End If
-            colParams.Add(MakeParameter("@UserType", lstUserType.SelectedItem.Value.ToString))
-            colParams.Add(MakeParameter("@Username", strNewUNPWD))
-            colParams.Add(MakeParameter("@Password", strNewUNPWD2))
-            colParams.Add(MakeParameter("@Title", lstTitle.SelectedItem.Value.ToString))
+            colParams.Add(MakeParameter("@UserType", lstUserType.SelectedItem.Value))
+            colParams.Add(MakeParameter("@Username", strNewUsername))
+            colParams.Add(MakeParameter("@Password", strNewPassword))
+            colParams.Add(MakeParameter("@Title", lstTitle.SelectedItem.Value))
             colParams.Add(MakeParameter("@FirstName", txtFirstName.Text))
             colParams.Add(MakeParameter("@LastName", txtLastName.Text))
             colParams.Add(MakeParameter("@JobTitle", txtJobTitle.Text))

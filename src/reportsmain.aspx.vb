@@ -30,19 +30,19 @@ Public Class reportsmain
         'Put user code to initialize the page here
 
         If Page.IsPostBack = False Then
-            ' blnDMode stays 0 when dmode is missing, not numeric or beyond an Integer, so the page
+            ' intDMode stays 0 when dmode is missing, not numeric or beyond an Integer, so the page
             ' falls back to the normal list with its side buttons shown.
-            Dim blnDMode As Integer
+            Dim intDMode As Integer
 
             btnApply.Visible = False
 
             If IsNumeric(Request.QueryString("dmode")) = True AndAlso Math.Abs(CDbl(Request.QueryString("dmode"))) <= Integer.MaxValue Then
-                blnDMode = CInt(Request.QueryString("dmode"))
+                intDMode = CInt(Request.QueryString("dmode"))
 
                 ' Only 1 switches to selection mode: side buttons hidden, the frame widened across
                 ' both columns and Apply shown. Any other number looks like 0 here but is still
                 ' passed on.
-                If blnDMode = 1 Then
+                If intDMode = 1 Then
                     cellButtons.Visible = False
                     cellIFRAME.ColSpan = 2
                     btnApply.Visible = True
@@ -51,8 +51,8 @@ Public Class reportsmain
 
             ' The mode goes into a hidden field and into the frame URL, so the framed list uses
             ' the same mode. For example, dmode=1 loads report_list.aspx?dmode=1.
-            txtDMode.Value = blnDMode.ToString
-            SysReportFrame.Attributes.Add("SRC", "report_list.aspx?dmode=" & blnDMode.ToString)
+            txtDMode.Value = intDMode.ToString
+            SysReportFrame.Attributes.Add("SRC", "report_list.aspx?dmode=" & intDMode.ToString)
         End If
 
         Page.DataBind()

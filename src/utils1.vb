@@ -182,7 +182,6 @@ Public Class utils1
                 'append the html
 
                 If blnEndTag = False Then
-                    blnEndTag = False
                     blnTags = False
                 End If
 
@@ -214,15 +213,13 @@ Public Class utils1
     End Function
 
     Function GUIDGen() As String
-        Dim strRowID As String
         Dim prmGUID As SqlParameter
         Dim intAffectedRows As Integer
 
         prmGUID = New SqlParameter("@myid", SqlDbType.UniqueIdentifier, 16, "myid")
         prmGUID.Direction = ParameterDirection.Output
         intAffectedRows = ExecuteNonQuery(ConfigurationSettings.AppSettings("CRMDSN"), CommandType.StoredProcedure, "sp_guidgen1", prmGUID)
-        strRowID = prmGUID.Value.ToString
-        Return strRowID
+        Return prmGUID.Value.ToString
     End Function
 
     Function ConvertQuotes(ByVal strIn As String)
