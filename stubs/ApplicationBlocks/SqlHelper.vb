@@ -52,9 +52,8 @@ Namespace Microsoft.ApplicationBlocks.Data
             Try
                 cn.Open()
                 Dim cmd As SqlCommand = CreateCommand(cn, commandType, commandText, commandParameters)
-                Dim dr As SqlDataReader = cmd.ExecuteReader(CommandBehavior.CloseConnection)
                 ' Parameters are left on the command: OUTPUT values arrive when the reader is closed.
-                Return dr
+                Return cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Catch
                 cn.Close()
                 Throw

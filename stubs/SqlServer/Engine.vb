@@ -18,7 +18,7 @@ Friend Class Frame
 End Class
 
 Friend Class Node
-    Public Kind As String, T As List(Of Tok), A As Node, B As Node, Kids As List(Of Node), Src As String
+    Public Kind As String, T As List(Of Tok), Body As Node, ElseBody As Node, Kids As List(Of Node), Src As String
 End Class
 
 Friend Class Arg
@@ -63,9 +63,9 @@ Friend Module Parse
         If k.W("IF", "WHILE") Then
             i += 1 : n.T = Read(t, i, "IF")
             If i >= t.Count Then Throw New TsqlError("Incorrect syntax near the end of " & k.Up & ".")
-            n.A = Stmt(t, i, src)
+            n.Body = Stmt(t, i, src)
             While i < t.Count AndAlso t(i).Text = ";" : i += 1 : End While
-            If k.W("IF") AndAlso i < t.Count AndAlso t(i).W("ELSE") Then i += 1 : n.B = Stmt(t, i, src)
+            If k.W("IF") AndAlso i < t.Count AndAlso t(i).W("ELSE") Then i += 1 : n.ElseBody = Stmt(t, i, src)
             Return n
         End If
         If k.W("CREATE", "ALTER") AndAlso nx.W("PROC", "PROCEDURE", "FUNCTION", "VIEW", "TRIGGER") Then
@@ -230,12 +230,12 @@ Friend Class Session
                 Next
             Case "IF"
                 If Cond(n.T, f) Then
-                    Run(n.A, f)
-                ElseIf n.B IsNot Nothing Then
-                    Run(n.B, f)
+                    Run(n.Body, f)
+                ElseIf n.ElseBody IsNot Nothing Then
+                    Run(n.ElseBody, f)
                 End If
             Case "WHILE"
-                While Not f.Returned AndAlso Cond(n.T, f) : Run(n.A, f) : End While
+                While Not f.Returned AndAlso Cond(n.T, f) : Run(n.Body, f) : End While
             Case "DECLARE" : DoDeclare(n.T, f)
             Case "SET" : DoSet(n.T, f)
             Case "RETURN"
@@ -278,14 +278,14 @@ Friend Class Session
     Function Eval(t As List(Of Tok), a As Integer, b As Integer, f As Frame, ty As String) As Object
         Dim v As TVar = Nothing
         If b - a = 1 AndAlso t(a).Kind = "v"c AndAlso f.Vars.TryGetValue(t(a).Text, v) Then Return If(ty Is Nothing, v.Value, ToNet(ty, v.Value))
-        Dim c = NewCtx(f), e = Tx(t, a, b, c)
+        Dim c = NewCtx(f), e = ToPgSql(t, a, b, c)
         If ty Is Nothing Then Return Scalar("SELECT " & e, c)
         Return ToNet(ty, Scalar("SELECT " & CastTo("(" & e & ")", ty), c))
     End Function
 
     Function Cond(t As List(Of Tok), f As Frame) As Boolean
         Dim c = NewCtx(f)
-        Return CInt(Scalar("SELECT CASE WHEN " & Tx(t, 0, t.Count, c) & " THEN 1 ELSE 0 END", c)) = 1
+        Return CInt(Scalar("SELECT CASE WHEN " & ToPgSql(t, 0, t.Count, c) & " THEN 1 ELSE 0 END", c)) = 1
     End Function
 
     Function Var(f As Frame, name As String) As TVar
@@ -329,7 +329,7 @@ Friend Class Session
     Function SelStart(t As List(Of Tok)) As Integer
         Dim j = 1
         If j < t.Count AndAlso t(j).W("DISTINCT", "ALL") Then j += 1
-        If j + 1 < t.Count AndAlso t(j).W("TOP") Then j = If(t(j + 1).Text = "(", Close(t, j + 1, t.Count) + 1, j + 2)
+        If j + 1 < t.Count AndAlso t(j).W("TOP") Then j = If(t(j + 1).Text = "(", MatchingParen(t, j + 1, t.Count) + 1, j + 2)
         Return j
     End Function
 
@@ -358,7 +358,7 @@ Friend Class Session
         Next
         q.AddRange(t.Skip(e))
         Dim c = NewCtx(f), n = 0L
-        Using cmd = Command(Tx(q, 0, q.Count, c), c), rd = cmd.ExecuteReader()
+        Using cmd = Command(ToPgSql(q, 0, q.Count, c), c), rd = cmd.ExecuteReader()
             While rd.Read()
                 n += 1
                 For k = 0 To vs.Count - 1 : vs(k).Value = ToNet(vs(k).Type, rd.GetValue(k)) : Next
@@ -373,7 +373,7 @@ Friend Class Session
 
     ' A plain statement: translated and run; rows go to the client as a result set.
     Sub RunSql(t As List(Of Tok), f As Frame)
-        Dim c = NewCtx(f), sql = Tx(t, 0, t.Count, c)
+        Dim c = NewCtx(f), sql = ToPgSql(t, 0, t.Count, c)
         Dim cmdNo = If(t(0).W("INSERT"), &HC3, If(t(0).W("DELETE"), &HC4, If(t(0).W("UPDATE"), &HC5, 0)))
         Using cmd = Command(sql, c), r = cmd.ExecuteReader()
             If r.FieldCount > 0 Then
@@ -554,7 +554,7 @@ Friend Class Session
     End Function
 
     Sub DropTemps(f As Frame)
-        For Each n In f.Temps : Exec("DROP TABLE IF EXISTS " & Q(n), New Ctx()) : Next
+        For Each n In f.Temps : Exec("DROP TABLE IF EXISTS " & QuoteName(n), New Ctx()) : Next
         f.Temps.Clear()
     End Sub
 
@@ -563,7 +563,7 @@ Friend Class Session
         If t.Count > 1 AndAlso t(1).Text = "(" Then
             Dim d As New Frame With {.InProc = f.InProc}
             Try
-                RunBatch(Convert.ToString(Eval(t, 2, Close(t, 1, t.Count), f, "nvarchar(max)")), d)
+                RunBatch(Convert.ToString(Eval(t, 2, MatchingParen(t, 1, t.Count), f, "nvarchar(max)")), d)
             Finally
                 DropTemps(d)
             End Try
@@ -600,7 +600,7 @@ Friend Class Session
     End Sub
 
     Sub Raise(t As List(Of Tok), f As Frame)
-        Dim ar = Split(t, 2, Close(t, 1, t.Count))
+        Dim ar = Split(t, 2, MatchingParen(t, 1, t.Count))
         Dim k = 3, msg = Convert.ToString(Eval(t, ar(0)(0), ar(0)(1), f, Nothing))
         msg = Text.RegularExpressions.Regex.Replace(msg, "%[-+ 0#]*\d*[disuxXo]",
             Function(m)
@@ -638,10 +638,10 @@ Friend Class Session
         Dim i = 2, name = NameAt(t, i), temp = name.StartsWith("#"), c = NewCtx(f), cat As New List(Of String())
         If t(0).W("ALTER") Then
             If Not t(i).W("ADD") Then RunSql(t, f) : Return
-            Exec("ALTER TABLE " & Q(name) & " " & String.Join(", ", Split(t, i + 1, t.Count).Select(Function(r) "ADD " & ColDef(t, r(0), r(1), c, cat))), c)
+            Exec("ALTER TABLE " & QuoteName(name) & " " & String.Join(", ", Split(t, i + 1, t.Count).Select(Function(r) "ADD " & ColDef(t, r(0), r(1), c, cat))), c)
         Else
-            Dim defs = Split(t, i + 1, Close(t, i, t.Count)).Select(Function(r) ColDef(t, r(0), r(1), c, cat)).ToList()
-            Exec("CREATE " & If(temp, "TEMP ", "") & "TABLE " & Q(name) & " (" & String.Join(", ", defs) & ")", c)
+            Dim defs = Split(t, i + 1, MatchingParen(t, i, t.Count)).Select(Function(r) ColDef(t, r(0), r(1), c, cat)).ToList()
+            Exec("CREATE " & If(temp, "TEMP ", "") & "TABLE " & QuoteName(name) & " (" & String.Join(", ", defs) & ")", c)
             If temp AndAlso f.InProc Then f.Temps.Add(name)
         End If
         If Not temp Then Catalog.Add(name, cat, Pg)
@@ -650,15 +650,15 @@ Friend Class Session
     Function ColDef(t As List(Of Tok), s As Integer, e As Integer, c As Ctx, cat As List(Of String())) As String
         If t(s).W("CONSTRAINT", "PRIMARY", "UNIQUE", "FOREIGN", "CHECK", "INDEX") Then
             Dim k = t.GetRange(s, e - s).Where(Function(z) Not z.W("ASC", "DESC")).ToList()
-            Return Tx(k, 0, k.Count, c)
+            Return ToPgSql(k, 0, k.Count, c)
         End If
         Dim ty As String = Nothing, j = ParseType(t, s + 1, ty), x = "", rest As New List(Of Tok)
         While j < e
             If t(j).W("IDENTITY") Then
                 Dim sd = "1", inc = "1"
                 If j + 1 < e AndAlso t(j + 1).Text = "(" Then
-                    Dim cl = Close(t, j + 1, e), ar = Split(t, j + 2, cl)
-                    sd = Tx(t, ar(0)(0), ar(0)(1), c) : inc = Tx(t, ar(1)(0), ar(1)(1), c) : j = cl
+                    Dim cl = MatchingParen(t, j + 1, e), ar = Split(t, j + 2, cl)
+                    sd = ToPgSql(t, ar(0)(0), ar(0)(1), c) : inc = ToPgSql(t, ar(1)(0), ar(1)(1), c) : j = cl
                 End If
                 x = " GENERATED BY DEFAULT AS IDENTITY (START WITH " & sd & " INCREMENT BY " & inc & ")"
             ElseIf Not t(j).W("ROWGUIDCOL", "ASC", "DESC") Then
@@ -667,20 +667,20 @@ Friend Class Session
             j += 1
         End While
         cat.Add({t(s).Text, ty})
-        Return Q(t(s).Text) & " " & PgType(ty) & x & " " & Tx(rest, 0, rest.Count, c)
+        Return QuoteName(t(s).Text) & " " & PgType(ty) & x & " " & ToPgSql(rest, 0, rest.Count, c)
     End Function
 
     ' CREATE VIEW; its columns' declared types come from the table columns they select.
     Sub CreateView(t As List(Of Tok), f As Frame, alter As Boolean)
         Dim i = 2, name = NameAt(t, i), c = NewCtx(f)
         While Not t(i).W("AS") : i += 1 : End While
-        Exec(If(alter, "CREATE OR REPLACE VIEW ", "CREATE VIEW ") & Q(name) & " AS " & Tx(t, i + 1, t.Count, c), c)
+        Exec(If(alter, "CREATE OR REPLACE VIEW ", "CREATE VIEW ") & QuoteName(name) & " AS " & ToPgSql(t, i + 1, t.Count, c), c)
         Dim al As New Dictionary(Of String, String())(StringComparer.OrdinalIgnoreCase), cat As New List(Of String())
         For j = i + 3 To t.Count - 1
             If t(j - 1).W("AS") AndAlso (t(j - 2).Kind = "w"c OrElse t(j - 2).Kind = "q"c) Then al(t(j).Text) = {t(j).Text, t(j - 2).Text}
         Next
         Using cmd As New NpgsqlCommand("SELECT attname FROM pg_attribute WHERE attrelid = $1::regclass AND attnum > 0 ORDER BY attnum", Pg)
-            cmd.Parameters.Add(New NpgsqlParameter With {.Value = Q(name)})
+            cmd.Parameters.Add(New NpgsqlParameter With {.Value = QuoteName(name)})
             Using r = cmd.ExecuteReader()
                 While r.Read()
                     Dim col = r.GetString(0), a As String() = Nothing, hasAlias = al.TryGetValue(col, a)
@@ -696,7 +696,7 @@ Friend Class Session
 
     ' CREATE FUNCTION name (@a type, ...) RETURNS type AS BEGIN RETURN expr END -> a PostgreSQL SQL function.
     Sub CreateFunction(t As List(Of Tok))
-        Dim i = 2, name = NameAt(t, i), cl = Close(t, i, t.Count), c As New Ctx With {.Args = New List(Of String)}, tys As New List(Of String)
+        Dim i = 2, name = NameAt(t, i), cl = MatchingParen(t, i, t.Count), c As New Ctx With {.Args = New List(Of String)}, tys As New List(Of String)
         For Each r In Split(t, i + 1, cl)
             Dim ty As String = Nothing
             ParseType(t, If(t(r(0) + 1).W("AS"), r(0) + 2, r(0) + 1), ty)
@@ -714,8 +714,8 @@ Friend Class Session
         Dim e = t.Count
         If t(e - 1).W("END") Then e -= 1
         While e > i AndAlso t(e - 1).Text = ";" : e -= 1 : End While
-        Exec("CREATE OR REPLACE FUNCTION " & Q(name) & "(" & String.Join(", ", tys) & ") RETURNS " & PgType(rt) &
-             " LANGUAGE sql STABLE AS $tsql$ SELECT " & CastTo("(" & Tx(t, i + 1, e, c) & ")", rt) & " $tsql$", c)
+        Exec("CREATE OR REPLACE FUNCTION " & QuoteName(name) & "(" & String.Join(", ", tys) & ") RETURNS " & PgType(rt) &
+             " LANGUAGE sql STABLE AS $tsql$ SELECT " & CastTo("(" & ToPgSql(t, i + 1, e, c) & ")", rt) & " $tsql$", c)
     End Sub
 
     Sub Drop(t As List(Of Tok), f As Frame)
@@ -723,7 +723,7 @@ Friend Class Session
         If t(1).W("PROC", "PROCEDURE") Then
             Procs.Remove(name, Pg)
         ElseIf t(1).W("FUNCTION") Then
-            Exec("DROP FUNCTION IF EXISTS " & Q(name), New Ctx())
+            Exec("DROP FUNCTION IF EXISTS " & QuoteName(name), New Ctx())
         Else
             RunSql(t, f)
             If t(1).W("TABLE", "VIEW") Then Catalog.Remove(name, Pg)

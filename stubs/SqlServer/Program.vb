@@ -87,11 +87,11 @@ Module Program
 
     Function Main(args As String()) As Integer
         AppContext.SetSwitch("Npgsql.EnableSqlRewriting", False)
-        Dim file = If(args.Length > 0, args(0), If(IO.File.Exists("SqlServer.settings"), "SqlServer.settings",
+        Dim settingsFile = If(args.Length > 0, args(0), If(IO.File.Exists("SqlServer.settings"), "SqlServer.settings",
             Path.Combine(AppContext.BaseDirectory, "..", "..", "..", "SqlServer.settings")))
-        file = Path.GetFullPath(file)
+        settingsFile = Path.GetFullPath(settingsFile)
         Dim cfg As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
-        For Each line In IO.File.ReadAllLines(file)
+        For Each line In IO.File.ReadAllLines(settingsFile)
             Dim l = line.Trim(), p = l.IndexOf("="c)
             If l.StartsWith("#") OrElse p < 0 Then Continue For
             cfg(l.Substring(0, p).Trim()) = l.Substring(p + 1).Trim()
@@ -103,7 +103,7 @@ Module Program
             adm.Open()
             cmd.Parameters.Add(New NpgsqlParameter With {.Value = db})
             If CLng(cmd.ExecuteScalar()) = 0 Then
-                Using c2 As New NpgsqlCommand("CREATE DATABASE " & Q(db), adm) : c2.ExecuteNonQuery() : End Using
+                Using c2 As New NpgsqlCommand("CREATE DATABASE " & QuoteName(db), adm) : c2.ExecuteNonQuery() : End Using
                 created = True
             End If
         End Using
@@ -115,7 +115,7 @@ Module Program
             Using s As New Session()
                 For Each sql In Support : s.Exec(sql, New Ctx()) : Next
                 s.Pg.ReloadTypes()                              ' citext may be new
-                If created Then LoadSchema(s, Path.Combine(Path.GetDirectoryName(file), cfg("Schema")))
+                If created Then LoadSchema(s, Path.Combine(Path.GetDirectoryName(settingsFile), cfg("Schema")))
                 Catalog.Load(s.Pg)
                 Procs.Load(s.Pg)
             End Using
@@ -123,7 +123,7 @@ Module Program
             Console.Error.WriteLine("SQL Server stand-in: " & ex.Message)
             If created Then
                 NpgsqlConnection.ClearAllPools()
-                Using adm As New NpgsqlConnection(admin), cmd As New NpgsqlCommand("DROP DATABASE " & Q(db) & " WITH (FORCE)", adm)
+                Using adm As New NpgsqlConnection(admin), cmd As New NpgsqlCommand("DROP DATABASE " & QuoteName(db) & " WITH (FORCE)", adm)
                     adm.Open() : cmd.ExecuteNonQuery()
                 End Using
             End If
@@ -139,9 +139,9 @@ Module Program
         Loop
     End Function
 
-    Sub LoadSchema(s As Session, file As String)
+    Sub LoadSchema(s As Session, schemaFile As String)
         Dim errs = 0, n = 0
-        For Each b In Regex.Split(IO.File.ReadAllText(file), "^[ \t]*GO[ \t]*(?:--[^\n]*)?\r?$", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
+        For Each b In Regex.Split(IO.File.ReadAllText(schemaFile), "^[ \t]*GO[ \t]*(?:--[^\n]*)?\r?$", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
             n += 1
             If b.Trim() = "" Then Continue For
             Try
@@ -152,7 +152,7 @@ Module Program
                 Console.Error.WriteLine("schema batch " & n & " failed: " & If(pe IsNot Nothing, pe.MessageText, ex.Message) & vbLf & "    at: " & first)
             End Try
         Next
-        If errs > 0 Then Throw New TsqlError(errs & " batch(es) of " & file & " failed; the database was not kept.")
+        If errs > 0 Then Throw New TsqlError(errs & " batch(es) of " & schemaFile & " failed; the database was not kept.")
         s.Scalar("SELECT tsql_resync()", New Ctx())
     End Sub
 

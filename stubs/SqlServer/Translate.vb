@@ -107,7 +107,7 @@ Friend Module Tr
     End Function
 
     ' Index of the ")" matching the "(" at i.
-    Function Close(t As List(Of Tok), i As Integer, b As Integer) As Integer
+    Function MatchingParen(t As List(Of Tok), i As Integer, b As Integer) As Integer
         Dim d = 0
         For j = i To b - 1
             If t(j).Kind = "o"c Then
@@ -137,7 +137,7 @@ Friend Module Tr
         If i >= t.Count Then Throw New TsqlError("A type name is missing.")
         ty = t(i).Text.ToLowerInvariant() : i += 1
         If i < t.Count AndAlso t(i).Text = "(" AndAlso t(i).Kind = "o"c Then
-            Dim cl = Close(t, i, t.Count)
+            Dim cl = MatchingParen(t, i, t.Count)
             ty &= "(" & String.Join("", t.GetRange(i + 1, cl - i - 1).Select(Function(k) k.Text.ToLowerInvariant())) & ")"
             i = cl + 1
         End If
@@ -243,7 +243,7 @@ Friend Module Tr
     End Function
 
     ' A created name: PostgreSQL folds unquoted names to lower case, so created names are lower case.
-    Function Q(name As String) As String
+    Function QuoteName(name As String) As String
         Return """" & name.ToLowerInvariant().Replace("""", """""") & """"
     End Function
 
@@ -299,7 +299,7 @@ Friend Module Tr
     End Function
 
     ' Translates tokens t(a..b-1) of one T-SQL statement or expression into PostgreSQL SQL.
-    Function Tx(t As List(Of Tok), a As Integer, b As Integer, c As Ctx) As String
+    Function ToPgSql(t As List(Of Tok), a As Integer, b As Integer, c As Ctx) As String
         Dim o As New StringBuilder(), lims As New List(Of KeyValuePair(Of Integer, String)), depth = 0, i = a
         While i < b
             Dim k = t(i), nx = If(i + 1 < b, t(i + 1), New Tok("o"c, ""))
@@ -309,7 +309,7 @@ Friend Module Tr
                 Case "n"c : Emit(o, k.Text)
                 Case "x"c : Emit(o, "'\x" & k.Text & "'::bytea")
                 Case "v"c : Emit(o, VarRef(k.Text, c))
-                Case "q"c : Emit(o, Q(k.Text))
+                Case "q"c : Emit(o, QuoteName(k.Text))
                 Case "o"c
                     If k.Text = "(" AndAlso nx.W("NOLOCK") AndAlso i + 2 < b AndAlso t(i + 2).Text = ")" Then i += 3 : Continue While
                     If k.Text = "(" Then depth += 1
@@ -319,7 +319,7 @@ Friend Module Tr
                     End If
                     Emit(o, k.Text)
                 Case Else
-                    If nx.Text = "(" AndAlso nx.Kind = "o"c AndAlso Func(t, i, b, c, o) Then Continue While
+                    If nx.Text = "(" AndAlso nx.Kind = "o"c AndAlso TranslateCall(t, i, b, c, o) Then Continue While
                     Select Case k.Up
                         Case "SELECT"
                             Emit(o, "SELECT") : i += 1
@@ -327,10 +327,10 @@ Friend Module Tr
                             If i < b AndAlso t(i).W("TOP") Then
                                 Dim lm As String
                                 If t(i + 1).Text = "(" Then
-                                    Dim cl = Close(t, i + 1, b)
-                                    lm = "(" & Tx(t, i + 2, cl, c) & ")" : i = cl + 1
+                                    Dim cl = MatchingParen(t, i + 1, b)
+                                    lm = "(" & ToPgSql(t, i + 2, cl, c) & ")" : i = cl + 1
                                 Else
-                                    lm = Tx(t, i + 1, i + 2, c) : i += 2
+                                    lm = ToPgSql(t, i + 1, i + 2, c) : i += 2
                                 End If
                                 Dim pc = i < b AndAlso t(i).W("PERCENT")
                                 If pc AndAlso lm <> "100" Then Throw New TsqlError("TOP n PERCENT is not supported by the stand-in.")
@@ -350,11 +350,11 @@ Friend Module Tr
                             If nx.Up = "PRIMARY" AndAlso Not (i + 2 < b AndAlso t(i + 2).W("KEY")) Then i += 1 Else Emit(o, "ON")
                         Case "WITH"
                             If nx.Text = "(" AndAlso i + 2 < b AndAlso t(i + 2).W("NOLOCK", "ROWLOCK", "UPDLOCK", "HOLDLOCK", "READPAST", "TABLOCK", "TABLOCKX", "NOWAIT", "PAD_INDEX", "FILLFACTOR", "IGNORE_DUP_KEY", "STATISTICS_NORECOMPUTE", "ALLOW_ROW_LOCKS", "ALLOW_PAGE_LOCKS") Then
-                                i = Close(t, i + 1, b)
+                                i = MatchingParen(t, i + 1, b)
                             Else
                                 Emit(o, "WITH")
                             End If
-                        Case Else : Emit(o, If(k.Text.StartsWith("#"), Q(k.Text), k.Text))
+                        Case Else : Emit(o, If(k.Text.StartsWith("#"), QuoteName(k.Text), k.Text))
                     End Select
             End Select
             i += 1
@@ -364,9 +364,9 @@ Friend Module Tr
     End Function
 
     ' T-SQL functions that PostgreSQL spells or behaves differently; False leaves the call as written.
-    Function Func(t As List(Of Tok), ByRef i As Integer, b As Integer, c As Ctx, o As StringBuilder) As Boolean
-        Dim u = t(i).Up, cl = Close(t, i + 1, b), ar = Split(t, i + 2, cl)
-        Dim A = Function(n As Integer) If(n < ar.Count, Tx(t, ar(n)(0), ar(n)(1), c), "NULL")
+    Function TranslateCall(t As List(Of Tok), ByRef i As Integer, b As Integer, c As Ctx, o As StringBuilder) As Boolean
+        Dim u = t(i).Up, cl = MatchingParen(t, i + 1, b), ar = Split(t, i + 2, cl)
+        Dim A = Function(n As Integer) If(n < ar.Count, ToPgSql(t, ar(n)(0), ar(n)(1), c), "NULL")
         Dim P = Function() "'" & Part(t(ar(0)(0)).Text) & "'"
         Dim r As String
         Select Case u
@@ -383,7 +383,7 @@ Friend Module Tr
             Case "SPACE" : r = "repeat(' ', " & A(0) & ")"
             Case "ROUND" : r = "round(CAST(" & A(0) & " AS numeric), " & A(1) & ")"
             Case "IIF" : r = "(CASE WHEN " & A(0) & " THEN " & A(1) & " ELSE " & A(2) & " END)"
-            Case "COUNT" : r = "CAST(count(" & Tx(t, i + 2, cl, c) & ") AS integer)"
+            Case "COUNT" : r = "CAST(count(" & ToPgSql(t, i + 2, cl, c) & ") AS integer)"
             Case "DATEDIFF" : r = "tsql_datediff(" & P() & ", CAST(" & A(1) & " AS timestamp), CAST(" & A(2) & " AS timestamp))"
             Case "DATEADD" : r = "tsql_dateadd(" & P() & ", CAST(" & A(1) & " AS integer), CAST(" & A(2) & " AS timestamp))"
             Case "DATEPART" : r = "tsql_datepart(" & P() & ", CAST(" & A(1) & " AS timestamp))"
@@ -397,7 +397,7 @@ Friend Module Tr
                 End While
                 Dim ty As String = Nothing
                 ParseType(t, j + 1, ty)
-                r = CastTo(Tx(t, i + 2, j, c), ty)
+                r = CastTo(ToPgSql(t, i + 2, j, c), ty)
             Case "CONVERT"
                 Dim ty As String = Nothing
                 ParseType(t, ar(0)(0), ty)
