@@ -35,11 +35,6 @@ Public Class EventTests
         Return CInt(Browser.Attribute(Regex.Match(strHtml, "<input[^>]*id=""hdnEventID""[^>]*>").Value, "value"))
     End Function
 
-    ''' <summary>The browser's own HttpClient (its log-on cookie), for what Browser does not do.</summary>
-    Private Shared Function Client(ByVal objBrowser As Browser) As HttpClient
-        Return objBrowser.objClient
-    End Function
-
     ''' <summary>Posts the current page's form as multipart/form-data with the GIF as File1.</summary>
     Private Shared Function Upload(ByVal objBrowser As Browser, ByVal colFields As Dictionary(Of String, String)) As String
         Dim objContent As New MultipartFormDataContent()
@@ -53,7 +48,7 @@ Public Class EventTests
         Dim objFile As New ByteArrayContent(arrGif)
         objFile.Headers.ContentType = New Headers.MediaTypeHeaderValue("image/gif")
         objContent.Add(objFile, """File1""", """pic.gif""")
-        Return Client(objBrowser).PostAsync(objBrowser.Url, objContent).Result.Content.ReadAsStringAsync().Result
+        Return objBrowser.objClient.PostAsync(objBrowser.Url, objContent).Result.Content.ReadAsStringAsync().Result
     End Function
 
     Private Shared Function MonthShown(ByVal strHtml As String) As String
@@ -202,7 +197,7 @@ Public Class EventTests
         Dim intEventID As Integer = NewEvent(objBrowser, colFields, True)
         Assert.Equal("pic.gif", CStr(Database.Scalar("SELECT EventFile1 FROM tbl_EventCalendar WHERE EventID = @p0 AND EventPublish = 1 AND NonWorkingEvent = 1 AND CategoryID = @p1", intEventID, intCategoryID)))
         Assert.Equal(intCategoryID, CInt(Database.Scalar("SELECT ItemID FROM tbl_EventPublish WHERE EventID = @p0", intEventID)))
-        Dim objResponse As HttpResponseMessage = Client(objBrowser).GetAsync("get_EventImage.aspx?EventID=" & intEventID).Result
+        Dim objResponse As HttpResponseMessage = objBrowser.objClient.GetAsync("get_EventImage.aspx?EventID=" & intEventID).Result
         Assert.Equal(arrGif, objResponse.Content.ReadAsByteArrayAsync().Result)
 
         Dim strHtml As String = objBrowser.Get("modules/events/EventsManager.aspx?EventID=" & intEventID)
@@ -231,7 +226,7 @@ Public Class EventTests
         Assert.Contains("April - May", strHtml)
         Assert.Contains("04/01/2027 - 05/02/2027", strHtml)
         Assert.Contains("src=""get_EventImage.aspx?EventID=" & intEventID & """", strHtml)
-        Dim objResponse As HttpResponseMessage = Client(objBrowser).GetAsync("get_EventImage.aspx?EventID=" & intEventID).Result
+        Dim objResponse As HttpResponseMessage = objBrowser.objClient.GetAsync("get_EventImage.aspx?EventID=" & intEventID).Result
         Assert.Equal("image/gif", objResponse.Content.Headers.ContentType.MediaType)
     End Sub
 
@@ -257,7 +252,7 @@ Public Class EventTests
         Assert.Single(colMail)
         Assert.Contains("Subject: New Event Posted", colMail(0))
         Dim intEventID As Integer = CInt(Database.Scalar("SELECT EventID FROM tbl_EventCalendar WHERE EventTitle = @p0 AND EventPublish = 0 AND EventFile1 = 'pic.gif'", strTitle))
-        Assert.Equal(arrGif, Client(objBrowser).GetAsync("get_EventImage.aspx?EventID=" & intEventID).Result.Content.ReadAsByteArrayAsync().Result)
+        Assert.Equal(arrGif, objBrowser.objClient.GetAsync("get_EventImage.aspx?EventID=" & intEventID).Result.Content.ReadAsByteArrayAsync().Result)
     End Sub
 
     ''' <summary>A minimal SMTP server: takes every message sent to it until the listener stops.</summary>

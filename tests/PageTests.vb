@@ -1,5 +1,3 @@
-Imports System.Text.RegularExpressions
-
 ''' <summary>The pages that need no database of their own.</summary>
 Public Class PageTests
 
